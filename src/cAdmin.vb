@@ -6,6 +6,58 @@ Public Class cAdmin
     Friend Shared DevMode As Boolean = False
     Friend Shared DPI_Correction As Single = 1
     Friend Shared AppLog As New ArrayList
+    Friend Const Table_Projects As Integer = 5
+
+    ''' <summary>Result forms by their kfrm* form IDs.</summary>
+    Friend Enum Form_ID
+        OutputResults_Stress_Effective = kfrmStressEff
+        OutputResults_Stress_Total = kfrmStressTotal
+        OutputResults_Shaft_Resistance = kfrmShaft_Resistance
+        OutputResults_Pile_Resistance = kfrmPile_Resistance
+        OutputResults_Analysis_Summary = kfrmSummary
+        OutputResults_Settlement = kfrmSettlement
+        OutputResults_Pile_Residual = kfrmResidual
+        OutputResults_Embedment_Analysis = kfrmEmbedment
+        OutputResults_Neutral_Plane = kfrmNeutral_Plane
+        OutputResults_Pile_Profile = kfrmPile_Profile
+        OutputResults_Head_Down_Test = kfrmHead_Down_Test
+        OutputResults_O_Cell_Test = kfrmO_Cell_Test
+        OutputResults_Toe_Resistance = kfrmToe_Resistance
+    End Enum
+    ''' <summary>Window geometry variables (kForm_*), kept per form ID in the user defaults.</summary>
+    Friend Enum Form_Properties
+        Width = kForm_Width
+        Height = kForm_Height
+        PositionLeft = kForm_Left
+        PositionTop = kForm_Top
+        Window_State = kForm_State
+    End Enum
+    ''' <summary>Dataset read by Get_Base_Variable: 0 user defaults, 1 project data.</summary>
+    Friend Enum DataType
+        Number = kDefaults_Dataset
+        Text = kData_Dataset
+    End Enum
+    Friend Enum OutputType
+        Print = kData_Dataset
+    End Enum
+    Friend Enum System_ID
+        Output_Analysis = kProj_Name
+    End Enum
+    Friend Enum Variable_ID
+        Project_Name = kGroup_Info
+    End Enum
+    ''' <summary>Pile_Design_Method numbers set from variable 133 in a3_Initialize_Computation.</summary>
+    Friend Enum Method
+        LRFD_Bowles = 1
+        ASD_Tomlinson = 2
+        ASD_Nordlund_Clay = 3
+        ASD_Nordlund_Granular = 4
+        Semi_Empirical = 5
+        LCPC_Bustamante = 6
+        NGI_ODA = 7
+        FHWA_GEC12 = 8
+    End Enum
+
 
 
     Friend Shared Sub View_Application_Log()

@@ -104,8 +104,8 @@ Partial Public Class clsAnalysis
         Load_Test_Step = 0
         Unload_Step = 0
 
-        Final_Load = cVariables.Get_Base_Variable(162)
-        Load_Test_Depth_Z = cVariables.Get_Base_Variable(165)
+        Final_Load = cVariables.Get_Base_Variable(162, 110)
+        Load_Test_Depth_Z = cVariables.Get_Base_Variable(165, 110)
         ' Final_Load is kept within 25..1000: zero or negative falls back to 25, and anything
         ' above 1000 is capped. The mesh built below always reaches 1000, so the truncation loop
         ' always finds its end point.
@@ -126,10 +126,10 @@ Partial Public Class clsAnalysis
         Load_Test_Depth_Z *= 100000
 
         GoTo_Exit_Sub = False
-        If cVariables.Get_Base_Variable(841) = "Include" Then GoTo_Exit_Sub = True
+        If cVariables.Get_Base_Variable(841, 110) = "Include" Then GoTo_Exit_Sub = True
         'Include Pore Pressure
         GoTo_Pore_Pressure = False
-        If cVariables.Get_Base_Variable(166) = "Include" Then GoTo_Pore_Pressure = True
+        If cVariables.Get_Base_Variable(166, 110) = "Include" Then GoTo_Pore_Pressure = True
 
         Cancel = frmProgress.Update_Progress
 
@@ -795,7 +795,7 @@ next_region_point:
         If lTemp = MsgBoxResult.Cancel Then Exit Sub
 
         'Update variables all layers
-        cVariables.Set_Base_Variable("Static", 133)
+        cVariables.Set_Base_Variable("Static", 133, 110)
         Dim Layer_Counter As Integer
         Dim Beta_Static As Double
         Dim Beta_Dense_Gravel As Double

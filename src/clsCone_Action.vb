@@ -11,7 +11,7 @@ Public Class clsCone_Action
         ' cone-test mode.
         For i = 1 To InputInfo(Mode, 0).Count
             Dim VarID As Integer = InputInfo(Mode, i).VarID1
-            Dim idx As Integer = RevVarID.Item(VarID)
+            Dim idx As Integer = RevVarID(VarID)
             VariableInfo(idx).Visible = True
         Next i
 
@@ -21,7 +21,7 @@ Public Class clsCone_Action
             For i = 0 To CC.Count - 1
                 If Len(CC(i)) > 0 Then
                     Dim VarID As Integer = CInt(CC(i))
-                    Dim idx As Integer = RevVarID.Item(VarID)
+                    Dim idx As Integer = RevVarID(VarID)
                     VariableInfo(idx).Visible = False
                 End If
             Next i

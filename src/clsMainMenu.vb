@@ -3,6 +3,10 @@
 ''' its slot in myMenuItems and the ID taken by Modify_Menu_Item.
 ''' </summary>
 Friend Class clsMainMenu
+    Friend Enum Menu_Item
+        File_Output_Text = mnuExport_Results
+        Print = mnuPrint
+    End Enum
     ''' <summary>
     ''' These fields read the My.Forms default instances when clsMainMenu is constructed, creating
     ''' them if they are not yet open.

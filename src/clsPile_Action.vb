@@ -516,7 +516,7 @@ Public Class clsPile_Action
         ' A non-uniform pile reports its deepest profile record. A start of -1 lets a depth of 0
         ' count. On equal depths the first record wins, and with no records record 1 is used.
         If Shape = "Uniform" Then
-            ReturnValue = Global.UniPile5.cVariables.Get_Validated_Variable(VariableID:=815, GroupID:=PileID, ArrayID:=0, CBID:=1)
+            ReturnValue = Global.UniPile5.cVariables.Get_Validated_Variable(815, PileID, 0, 1)
         Else
             ArraySize = cVariables.Get_Base_Variable(VariableID:=824, GroupID:=PileID, ArrayID:=0, CBID:=1)
             Dim MaxDepth As Double = -1
@@ -530,12 +530,12 @@ Public Class clsPile_Action
 
             Next
 
-            ReturnValue = Global.UniPile5.cVariables.Get_Validated_Variable(VariableID:=825, GroupID:=PileID, ArrayID:=MaxID, CBID:=1)
+            ReturnValue = Global.UniPile5.cVariables.Get_Validated_Variable(825, PileID, MaxID, 1)
 
         End If
 
         ' The unit of 815 is used in both branches, so 825 is assumed to share it.
-        ReturnValue = ReturnValue & " " & Global.UniPile5.cVariables.Get_Units_Info(UnitID:=VariableInfo(RevVarID(815)).UnitID, Type:=False)
+        ReturnValue = ReturnValue & " " & Global.UniPile5.cVariables.Get_Units_Info(VariableInfo(RevVarID(815)).UnitID, False)
         Get_Pile_Embedment_Label = ReturnValue
     End Function
 End Class

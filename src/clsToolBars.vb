@@ -1,4 +1,11 @@
 Friend Class clsToolBars
+    Friend Enum Button
+        Print = btnPrint
+    End Enum
+    ''' <summary>Image IDs; 0 keeps the button's current image.</summary>
+    Friend Enum Toolbar_Item
+        Print = 0
+    End Enum
 
     Dim MainForm As Windows.Forms.Form = frmMain
     Dim ImageList As Windows.Forms.ImageList = frmImages.IconList

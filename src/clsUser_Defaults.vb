@@ -180,7 +180,7 @@ Public Class clsUser_Defaults
         Try
 
             iVar = RevVarID(VarID)
-            VarType = VariableInfo(iVar).VarType()
+            VarType = VariableInfo(iVar).VarType
             VarName = VariableInfo(iVar).Name
 
             Dim TableID As Integer

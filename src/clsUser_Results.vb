@@ -1,6 +1,12 @@
 Imports System.Data.OleDb
 
 Public Class clsUser_Results
+    ''' <summary>Which layer text frmOutput puts on a layer break row.</summary>
+    Friend Enum Result_Type_Marker
+        Stress_Layer = 0
+        Settlement_Layer = 1
+        Resistance_Layer = 2
+    End Enum
 
 #Region " Declarations "
 

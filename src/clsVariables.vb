@@ -508,25 +508,25 @@ Public Class clsVariables
 
 #Region "Get and Set Variable Values"
     ''' <summary>
-    ''' DatasetID 0 reads user defaults and 1 reads project data; any other value returns the text
+    ''' CBID 0 reads user defaults and 1 reads project data; any other value returns the text
     ''' "NULL".
     ''' </summary>
-    Friend Function Get_Base_Variable(VarID As Integer, GroupID As Integer, Optional ArrayID As Integer = 0, Optional DatasetID As Integer = 1) As String
+    Friend Function Get_Base_Variable(VariableID As Integer, GroupID As Integer, Optional ArrayID As Integer = 0, Optional CBID As Integer = 1) As String
 
         'This assumes that tData.Group = GroupID, and that tData.ArrayID = ArrayID
         Dim Base_Value As String = "NULL"
-        Select Case DatasetID
+        Select Case CBID
             Case 0
-                Base_Value = cUser_Defaults.Get_Data_From_tData(VarID, GroupID, ArrayID)
+                Base_Value = cUser_Defaults.Get_Data_From_tData(VariableID, GroupID, ArrayID)
             Case 1
-                Select Case VarID
+                Select Case VariableID
                     ' These VarIDs are read from cUniCone by ArrayID alone; GroupID is ignored for
                     ' them.
                     Case 184, 185, 186, 187, 188
                         'Data duplicated in Parent dataset
-                        Base_Value = cUniCone.Get_Array_Value(VarID, ArrayID)
+                        Base_Value = cUniCone.Get_Array_Value(VariableID, ArrayID)
                     Case Else
-                        Base_Value = cUser_Data.Get_Data_From_tData(VarID, GroupID, ArrayID)
+                        Base_Value = cUser_Data.Get_Data_From_tData(VariableID, GroupID, ArrayID)
                 End Select
         End Select
         Get_Base_Variable = Base_Value
@@ -534,14 +534,14 @@ Public Class clsVariables
     End Function
 
 
-    Friend Function Set_Base_Variable(Value As Object, VarID As Integer, GroupID As Integer, Optional ArrayID As Integer = 0, Optional DatasetID As Integer = 1) As Boolean
+    Friend Function Set_Base_Variable(New_Value As Object, VariableID As Integer, GroupID As Integer, Optional ArrayID As Integer = 0, Optional CBID As Integer = 1) As Boolean
         Dim Success As Boolean = False
         'This assumes that tData.Group = GroupID, and that tData.ArrayID = ArrayID
-        Select Case DatasetID
+        Select Case CBID
             Case 0
-                Success = cUser_Defaults.Set_Data_To_tData(Value, VarID, GroupID, ArrayID)
+                Success = cUser_Defaults.Set_Data_To_tData(New_Value, VariableID, GroupID, ArrayID)
             Case 1
-                Success = cUser_Data.Set_Data_To_tData(Value, VarID, GroupID, ArrayID)
+                Success = cUser_Data.Set_Data_To_tData(New_Value, VariableID, GroupID, ArrayID)
         End Select
         Set_Base_Variable = Success
 

@@ -118,6 +118,40 @@ Module xDeclare
 
     '############################
 
+
+    Friend Enum cUnits
+        English = 0
+    End Enum
+    Friend Enum clsVariable
+        Jet_Int32 = kType_Int32
+        Jet_Double = kType_Double
+        Jet_String = kType_String
+        Jet_Memo = kType_Memo
+    End Enum
+    ''' <summary>Indices into DB_Name, DB_File_Name, DB_Reset_File and DB_Max_Version.</summary>
+    Friend Enum DBType
+        ApplicationData = 0
+        UserDefaults = 1
+        UserData = 2
+        UserResults = 3
+    End Enum
+    ''' <summary>fStyle of tMainMenu rows.</summary>
+    Friend Enum MenuStyles
+        mnuItem = 0
+        mnuSeparator = 1
+    End Enum
+    ''' <summary>fStyle of tToolbars rows.</summary>
+    Friend Enum ButtonStyle
+        PushButton = 0
+        Separator = 1
+        ComboBox = 2
+        label = 3
+        UnitsCombobox = 4
+    End Enum
+    Friend Enum tile_item
+        Eslami_based_item_group = kGroup_Settings
+    End Enum
+
     'Enumeration constants
     Friend Const kfrmMain As Integer = 1
     Friend Const kfrmTreeGrid As Integer = 2
@@ -1011,4 +1045,13 @@ Module xDeclare
     ''' </summary>
     Friend DrwgInfo(1) As strDrwgInfo
     Friend Cone_Data As New ArrayList
+    ''' <summary>Pile_Design_Method values (a3_Initialize_Computation sets them from variable 133).</summary>
+    Friend Const xlPile_Resistance1_Beta As Integer = 1
+    Friend Const xlPile_Resistance2_Eslami As Integer = 2
+    Friend Const xlPile_Resistance3_Schmertmann As Integer = 3
+    Friend Const xlPile_Resistance4_Dutch As Integer = 4
+    Friend Const xlPile_Resistance5_LCPC As Integer = 5
+    Friend Const xlPile_Resistance6_Meyerhof As Integer = 6
+    Friend Const xlPile_Resistance7_D As Integer = 7
+    Friend Const xlPile_Resistance8_ONeill As Integer = 8
 End Module
