@@ -98,6 +98,8 @@ Public Class frmChart
     ''' 0.01333. The loop in Set_Axis_Scale assumes 11 entries.
     ''' </summary>
     Dim Scaling_Text() As String = {"1:1", "1:2", "1:3", "1:4", "1:5", "1:10", "1:20", "1:25", "1:50", "1:75", "1:100"}
+    ''' <summary>Separator between the numbers of the Debug.Print lines in Print_Chart.</summary>
+    Const iSpc As String = " "
 
 
     Friend Sub Initialize_Form(ByVal FormID As Integer, ByVal FormOptions() As Object)
@@ -480,6 +482,93 @@ Public Class frmChart
         Me.Cursor = Cursors.Default
 
         Me.Loading = False
+
+    End Sub
+    ''' <summary>
+    ''' Puts one series per line of chart ChartID into chart group 0 and into Series, in the order of
+    ''' its Labels, from the table cUser_Results builds for the matching results form (31 to 42).
+    ''' XCol and YCol give each series' columns of that table (Results, row 0 holds the row count):
+    ''' the depth charts plot against column 1 (depth), the load tests plot load against movement.
+    ''' Rows whose cells are not numbers (empty, "-") are left out. The summary (chart 5) gives one
+    ''' bar per share of the total resistance and names its series with the table's captions.
+    ''' </summary>
+    Private Sub Set_Series_Data()
+
+        Dim iSeries, iRow, nRows As Integer
+        Dim XCol() As Integer = {}
+        Dim YCol() As Integer = {}
+        Dim XData, YData As List(Of Double)
+
+        ' Build_Chart styles Series(0) to Series(nSeries - 1), so they exist even without results
+        cChart.ChartGroups(0).ChartData.SeriesList.Clear()
+        ReDim Series(nSeries(ChartID) - 1)
+        For iSeries = 0 To nSeries(ChartID) - 1
+            Series(iSeries) = cChart.ChartGroups(0).ChartData.SeriesList.AddNewSeries()
+        Next iSeries
+
+        Try
+            Select Case ChartID
+                Case 1 ' Total, pore and effective stress at the initial (columns 2 to 4) and final period (5 to 7)
+                    cUser_Results.Get_Results_Stress_Eff()
+                    XCol = {2, 3, 4, 5, 6, 7} : YCol = {1, 1, 1, 1, 1, 1}
+                Case 2
+                    cUser_Results.Get_Results_Stress_Total()
+                    XCol = {2} : YCol = {1}
+                Case 3 ' Cumulative shaft resistance, taper effect and their total
+                    cUser_Results.Get_Results_Shaft_Resistance()
+                    XCol = {29, 32, 33} : YCol = {1, 1, 1}
+                Case 4 ' Load in the pile (306), sum of resistance (307), Ru - sum Rs (308)
+                    cUser_Results.Get_Results_Pile_Resistance()
+                    XCol = {4, 5, 6} : YCol = {1, 1, 1}
+                Case 5 ' Row k holds the percentage in column 1 and its caption in column 2
+                    cUser_Results.Get_Results_Analysis_Summary_Chart()
+                    For iSeries = 0 To nSeries(ChartID) - 1
+                        Labels(ChartID, iSeries) = Results(iSeries + 1, 2)
+                        Series(iSeries).X.CopyDataIn(New Double() {1})
+                        Series(iSeries).Y.CopyDataIn(New Double() {CDbl(Results(iSeries + 1, 1))})
+                    Next iSeries
+                Case 6 ' Soil settlement (321) and pile group settlement (324), in the graph's units
+                    cUser_Results.Get_Results_Settlement(True)
+                    XCol = {5, 9} : YCol = {1, 1}
+                Case 7
+                    cUser_Results.Get_Results_Pile_Residual()
+                    XCol = {2, 3, 4} : YCol = {1, 1, 1}
+                Case 8
+                    cUser_Results.Get_Results_Embedment_Analysis()
+                    XCol = {2, 3, 4} : YCol = {1, 1, 1}
+                Case 9
+                    cUser_Results.Get_Results_Neutral_Plane()
+                    XCol = {2, 3, 4} : YCol = {1, 1, 1}
+                Case 10 ' As (211) and Asx (212)
+                    cUser_Results.Get_Results_Pile_Profile()
+                    XCol = {3, 4} : YCol = {1, 1}
+                Case 11 ' Loads: 1 head, 2 shaft, 3 toe; movements: 4 compression, 5 toe, 6 head
+                    cUser_Results.Get_Results_Head_Down_Test()
+                    XCol = {4, 5, 6, 5, 6} : YCol = {1, 1, 1, 3, 2}
+                Case 12 ' Upper side: 1 load, 2 cell, 5 head; lower side: 6 load, 7 cell, 9 toe
+                    cUser_Results.Get_Results_O_Cell_Test()
+                    XCol = {1, 1, 6, 6} : YCol = {2, 5, 7, 9}
+            End Select
+
+            nRows = CInt(Results(0, 0))
+            For iSeries = 0 To XCol.Length - 1
+                XData = New List(Of Double)
+                YData = New List(Of Double)
+                For iRow = 1 To nRows
+                    If IsNumeric(Results(iRow, XCol(iSeries))) AndAlso IsNumeric(Results(iRow, YCol(iSeries))) Then
+                        XData.Add(CDbl(Results(iRow, XCol(iSeries))))
+                        YData.Add(CDbl(Results(iRow, YCol(iSeries))))
+                    End If
+                Next iRow
+                Series(iSeries).X.CopyDataIn(XData.ToArray())
+                Series(iSeries).Y.CopyDataIn(YData.ToArray())
+            Next iSeries
+
+        Catch ex As Exception
+            AppLog.Add("Error in frmChart.Set_Series_Data(" & ChartID & ")...")
+            AppLog.Add("...Exception: " & ex.Message)
+            MsgBox("The results for this chart could not be read.", MsgBoxStyle.Exclamation, Title(ChartID))
+        End Try
 
     End Sub
     Private Sub Get_User_Defaults()

@@ -1,9 +1,10 @@
 ''' <summary>
 ''' The generic input form. One instance per input window (frmPreferences 3, frmInfo 4, frmSettings 5,
 ''' frmLayer 6, frmCone 7, frmPore 8, frmExcv 9, frmLoad 10, frmPile 11, frmMeshZ 13, frmFunction 15,
-''' frmPile_Group 16). Its rows come from InputInfo(FormID, i): each of VarID1 to VarID7 is a cell,
-''' a label (VarType 0) or a variable; a VarID equal to the one on its left (or 0) leaves the cell
-''' empty. A row with ArrayRef above 0 repeats for ArrayID 1 to the count held in variable ArrayRef.
+''' frmPile_Group 16). Its rows come from InputInfo(FormID, i) (table tInput): VarID1 to VarID7 are the
+''' cells, labels or variables; a row is shown when VarID1 is Visible; Level 0 is a heading, 1 a label
+''' and its value, 2 the column headers of a table, 3 its records, drawn once per ArrayID 1 to the
+''' count held in variable ArrayRef.
 ''' </summary>
 Public Class frmInput
 
@@ -80,7 +81,7 @@ Public Class frmInput
             FormWidth = Math.Max(450, CInt(FormWidth * cAdmin.DPI_Correction))
             FormHeight = 500
             FormTop = FormID * 10
-            FormLeft = FormID * 20
+            FormLeft = FormID * 20 + 150
         End If
         Me.Size = New Size(FormWidth, FormHeight)
         Me.StartPosition = FormStartPosition.Manual
@@ -303,8 +304,7 @@ Public Class frmInput
 
     ''' <summary>
     ''' One grid row: each run of equal VarIDs (0 = same as the one on its left) is one cell, drawn
-    ''' across the columns of its run (grid_CellPainting). Level 0 is a heading, 1 a label and its
-    ''' value, 2 the column headers of an array table, 3 one record of that table.
+    ''' across the columns of its run (grid_CellPainting).
     ''' </summary>
     Private Sub Add_Row(ByVal Row As strInputInfo, ByVal ArrayID As Integer, ByVal Used() As Boolean)
         Dim VarIDs() As Integer = {Row.VarID1, Row.VarID2, Row.VarID3, Row.VarID4, Row.VarID5, Row.VarID6, Row.VarID7}
@@ -495,8 +495,10 @@ Public Class frmInput
             w += grid.Columns(j).Width
             Last = j
         Next
-        ' A run shown in one column only is drawn by the grid itself.
-        If Last = Owner Then Exit Sub
+        ' A run shown in one column only, and a pick list in its own column (with its arrow), are
+        ' drawn by the grid itself.
+        Dim Is_List As Boolean = TypeOf Row.Cells(Owner) Is DataGridViewComboBoxCell
+        If Last = Owner Or (Is_List And e.ColumnIndex = Owner) Then Exit Sub
         Dim Span As New Rectangle(x0, e.CellBounds.Top, w, e.CellBounds.Height)
         ' The text stays in the part of the run that can be seen.
         If Span.Right > grid.DisplayRectangle.Right Then Span.Width = Math.Max(0, grid.DisplayRectangle.Right - Span.Left)
@@ -515,7 +517,7 @@ Public Class frmInput
         Dim Flags As TextFormatFlags = TextFormatFlags.VerticalCenter Or TextFormatFlags.EndEllipsis Or TextFormatFlags.SingleLine
         If Style.Alignment = DataGridViewContentAlignment.MiddleRight Then Flags = Flags Or TextFormatFlags.Right
         If Style.Alignment = DataGridViewContentAlignment.MiddleCenter Then Flags = Flags Or TextFormatFlags.HorizontalCenter
-        TextRenderer.DrawText(e.Graphics, CStr(Cell.Value), Style.Font, Span, Fore, Flags)
+        If Not Is_List Then TextRenderer.DrawText(e.Graphics, CStr(Cell.Value), Style.Font, Span, Fore, Flags)
         e.Graphics.ResetClip()
         e.Handled = True
     End Sub
@@ -630,7 +632,12 @@ Public Class frmInput
                     Next
                     Dim f As Font = Body_Font
                     If Cell.Style.Font IsNot Nothing Then f = Bold_Font
-                    e.Graphics.DrawString(CStr(Cell.Value), f, Brushes.Black, New RectangleF(x, y, w - 4, Line_Height))
+                    ' Text wider than its columns is cut to fit.
+                    Dim Text As String = CStr(Cell.Value)
+                    While Len(Text) > 0 And e.Graphics.MeasureString(Text, f).Width > w - 4
+                        Text = Text.Substring(0, Len(Text) - 1)
+                    End While
+                    e.Graphics.DrawString(Text, f, Brushes.Black, x, y)
                 End If
                 x += grid.Columns(j).Width * Ratio
             Next

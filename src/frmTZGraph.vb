@@ -287,6 +287,45 @@ Public Class frmTZGraph
 
     End Sub
 
+    ''' <summary>
+    ''' Puts the curve of the function group in view into Series(0) of chart group 0: for a user
+    ''' defined model its points (movement 867, force 866 in %, count 865), otherwise the model
+    ''' curve of cFunction_Action.Calc_tz_qz_Resistance at 51 movements from 0 to the movement
+    ''' limit (862). Movements are shown in the design units of variable 867.
+    ''' </summary>
+    Private Sub Set_Series_Data()
+
+        Dim i, nPoints As Integer
+        Dim Movement, Limit As Double
+        Dim Movements As New List(Of Double)
+        Dim Forces As New List(Of Double)
+
+        cChart.ChartGroups(0).ChartData.SeriesList.Clear()
+        ReDim Series(0)
+        Series(0) = cChart.ChartGroups(0).ChartData.SeriesList.AddNewSeries()
+
+        If GraphID = 6 Then
+            nPoints = cVariables.Get_Base_Variable(865, GroupID, 0, 1)
+            For i = 1 To nPoints
+                Movement = cVariables.Get_Base_Variable(867, GroupID, i, 1)
+                Movements.Add(CDbl(cVariables.xConvert_Double(CStr(Movement), 867, 2)))
+                Forces.Add(CDbl(cVariables.Get_Base_Variable(866, GroupID, i, 1)))
+            Next i
+        Else
+            Limit = cVariables.Get_Base_Variable(862, GroupID, 0, 1)
+            For i = 0 To 50
+                Movement = Limit * i / 50
+                Movements.Add(CDbl(cVariables.xConvert_Double(CStr(Movement), 867, 2)))
+                ' Calc_tz_qz_Resistance gives a fraction of the ultimate resistance
+                Forces.Add(100.0# * cFunction_Action.Calc_tz_qz_Resistance(GroupID, Movement))
+            Next i
+        End If
+
+        Series(0).X.CopyDataIn(Movements.ToArray())
+        Series(0).Y.CopyDataIn(Forces.ToArray())
+
+    End Sub
+
     Private Sub Set_Chart_Type()
 
         cChart.ChartGroups(0).ChartType = Chart2DTypeEnum.XYPlot
