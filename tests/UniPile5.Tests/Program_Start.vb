@@ -7,7 +7,11 @@ Friend Module Program_Start
     Private Started As Boolean = False
 
     Friend Sub Start_Program()
-        If Started Then Return
+        ' Tests may run on other threads than the start: each gets the writable culture the start sets up.
+        If Started Then
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo(User_Culture)
+            Return
+        End If
         Started = True
         If Directory.Exists("/tmp/UniPile5.Tests") Then Directory.Delete("/tmp/UniPile5.Tests", True)
         Dim Main_Application As New aMain

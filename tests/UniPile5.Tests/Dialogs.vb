@@ -1,0 +1,53 @@
+Imports System.Reflection
+
+''' <summary>
+''' Answers the modal dialogs an action shows, as a user would: each one's caption and message are
+''' recorded, then the first button whose text holds the next answer (or the first button) is clicked.
+''' </summary>
+Friend Module Dialogs
+
+    Friend Function Answer_Dialogs(ByVal Action As Action, ParamArray Answers() As String) As List(Of String)
+        Dim Seen As New List(Of String)
+        Dim Ticker As New Timer With {.Interval = 100}
+        AddHandler Ticker.Tick,
+            Sub()
+                For Each Dialog As Form In Application.OpenForms.Cast(Of Form).ToList
+                    If Not Dialog.Modal OrElse Not Dialog.Visible Then Continue For
+                    Seen.Add(Dialog.Text & ": " & Message_Of(Dialog))
+                    Dim Wanted As String = If(Seen.Count <= Answers.Length, Answers(Seen.Count - 1), "")
+                    Dim Buttons = All_Controls(Dialog).OfType(Of Button).ToList
+                    ' A path answers a file dialog: it goes into the file name box.
+                    If Wanted.StartsWith("/") Then
+                        All_Controls(Dialog).OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = Wanted
+                        Wanted = If(TypeOf Dialog.Tag Is SaveFileDialog OrElse Dialog.Text.StartsWith("Save") OrElse Dialog.Text.StartsWith("Export"), "Save", "Open")
+                    End If
+                    Dim Choice = Buttons.FirstOrDefault(Function(b) Wanted <> "" AndAlso b.Text.Replace("&", "").Contains(Wanted))
+                    If Choice Is Nothing Then Choice = Buttons.FirstOrDefault(Function(b) b.DialogResult = DialogResult.OK OrElse b.DialogResult = DialogResult.Yes)
+                    If Choice IsNot Nothing Then Choice.PerformClick() Else Dialog.Close()
+                    Exit For
+                Next
+            End Sub
+        Ticker.Start()
+        Try
+            Action()
+        Finally
+            Ticker.Stop()
+            Ticker.Dispose()
+        End Try
+        Return Seen
+    End Function
+
+    Private Function All_Controls(ByVal Parent As Control) As IEnumerable(Of Control)
+        Return Parent.Controls.Cast(Of Control).SelectMany(Function(c) {c}.Concat(All_Controls(c)))
+    End Function
+
+    ''' <summary>Labels' texts, or for Mono's message box its message field.</summary>
+    Private Function Message_Of(ByVal Dialog As Form) As String
+        Dim Texts = All_Controls(Dialog).OfType(Of Label).Select(Function(l) l.Text).ToList
+        For Each Field In Dialog.GetType.GetFields(BindingFlags.Instance Or BindingFlags.NonPublic)
+            If Field.FieldType Is GetType(String) Then Texts.Add(CStr(Field.GetValue(Dialog)))
+        Next
+        Return String.Join(" ", Texts)
+    End Function
+
+End Module
