@@ -13,6 +13,12 @@ Public Class ProjectTests
             Assert.NotEqual("Bridge Pier 4", cVariables.Get_Base_Variable(kProj_Name, kGroup_Info))
             Answer_Dialogs(Sub() Perform_Menu_Action("Open_Project", -1), Folder & "Pier.Unipile5")
             Assert.Equal("Bridge Pier 4", cVariables.Get_Base_Variable(kProj_Name, kGroup_Info))
+
+            ' The opened file heads the Recent Projects list, and its Open button opens it again.
+            cData_Action.New_Project("", False)
+            Seen = Answer_Dialogs(Sub() Perform_Menu_Action("Recent_Projects", -1), "Open")
+            Assert.Contains(Folder & "Pier.Unipile5", Seen(0))
+            Assert.Equal("Bridge Pier 4", cVariables.Get_Base_Variable(kProj_Name, kGroup_Info))
         Finally
             Application_Mode = "DEMO"
         End Try
