@@ -198,6 +198,7 @@ Public Class frmOutput
         Panel.ColumnCount = 1
         ' The toolbar row sizes to its content, and the grid takes the remaining height.
         Panel.RowStyles.Add(New RowStyle(SizeType.AutoSize))
+        Panel.RowStyles.Add(New RowStyle(SizeType.Percent, 100))
         Panel.Controls.Add(Me.ToolStrip, 0, 0)
         Panel.Controls.Add(Me.grid, 0, 1)
         Me.Controls.Add(Panel)

@@ -1,10 +1,12 @@
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' Starts the program once for all tests the way frmMain's Load does, in fresh local folders.
+''' Starts the program once for all tests, in fresh local folders, by showing its main form.
 ''' </summary>
 Friend Module Program_Start
     Private Started As Boolean = False
+    ''' <summary>The dialogs the start showed, each as "caption: message".</summary>
+    Friend Start_Dialogs As List(Of String)
 
     Friend Sub Start_Program()
         ' Tests may run on other threads than the start: each gets the writable culture the start sets up.
@@ -14,8 +16,11 @@ Friend Module Program_Start
         End If
         Started = True
         If Directory.Exists("/tmp/UniPile5.Tests") Then Directory.Delete("/tmp/UniPile5.Tests", True)
-        Dim Main_Application As New aMain
-        Main_Application.Initialize_Main_Application()
+        ' The main form's Load and Shown run aMain's two stages.
+        Start_Dialogs = Answer_Dialogs(Sub()
+                                           Main_Form.Show()
+                                           Application.DoEvents()
+                                       End Sub)
     End Sub
 
     Friend ReadOnly Property Main_Form As Form

@@ -1,0 +1,61 @@
+Public Class DataTests
+
+    Private Function Tree_Row(ByVal frmName As String) As Integer
+        Dim Tree = My.Forms.frmTreeGrid.grid
+        For r As Integer = 0 To Tree.Rows.Count - 1
+            If CStr(Tree(r, "frmName")) = frmName Then Return r
+        Next
+        Return -1
+    End Function
+
+    ''' <summary>Clicks the tree node that shows the form frmName.</summary>
+    Friend Sub Click_Node(ByVal frmName As String)
+        Dim r As Integer = Tree_Row(frmName)
+        My.Forms.frmTreeGrid.grid.Select(r, 9, r, 9)
+    End Sub
+
+    ''' <summary>Types Text into the cell of VarID (record ArrayID) of an input form and leaves the cell.</summary>
+    Friend Shared Function Type_In(ByVal Form As frmInput, ByVal VarID As Integer, ByVal ArrayID As Integer, ByVal Text As String) As List(Of String)
+        Dim Cell As DataGridViewCell = Nothing
+        For Each Row As DataGridViewRow In Form.grid.Rows
+            For Each c As DataGridViewCell In Row.Cells
+                If c.Tag IsNot Nothing AndAlso Field(c.Tag, "VarID") = VarID AndAlso Field(c.Tag, "ArrayID") = ArrayID Then Cell = c
+            Next
+        Next
+        Return Answer_Dialogs(
+            Sub()
+                Form.grid.CurrentCell = Cell
+                Form.grid.BeginEdit(True)
+                Form.grid.EditingControl.Text = Text
+                Form.grid.EndEdit()
+                Application.DoEvents()
+            End Sub)
+    End Function
+
+    Private Shared Function Field(ByVal Info As Object, ByVal Name As String) As Integer
+        Dim Member = Info.GetType.GetField(Name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+        Return If(Member Is Nothing, -1, CInt(Member.GetValue(Info)))
+    End Function
+
+    <Fact>
+    Public Sub A_Layer_Node_Shows_Its_Form_And_Edits_Go_Through_The_Checks()
+        Start_Program()
+        cData_Action.New_Project("", False)
+        Click_Node("frmLayer")
+        Assert.True(frmLayer.Visible)
+        Dim Layer As Integer = frmLayer.GroupID
+        Application_Mode = "PROFESSIONAL"
+        Try
+            Type_In(frmLayer, kLayer_Thickness, 0, "12")
+            Assert.Equal(12.0, CDbl(cVariables.Get_Base_Variable(kLayer_Thickness, Layer)))
+            Dim Seen = Type_In(frmLayer, kLayer_Thickness, 0, "abc")
+            Assert.Contains(Seen, Function(s) s.Contains("beyond the input range"))
+            Assert.Equal(12.0, CDbl(cVariables.Get_Base_Variable(kLayer_Thickness, Layer)))
+        Finally
+            Application_Mode = "DEMO"
+        End Try
+        Dim Refused = Type_In(frmLayer, kLayer_Density_top, 0, "1500")
+        Assert.Contains(Refused, Function(s) s.Contains("DEMO mode"))
+    End Sub
+
+End Class
