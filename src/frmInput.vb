@@ -209,17 +209,6 @@ Public Class frmInput
         Printer.Dispose()
     End Sub
 
-    ''' <summary>
-    ''' The test and program entry for one edit: stores NewText for VarID at ArrayID of the shown data
-    ''' set exactly as typing it in the cell does, and returns the text the cell shows afterwards.
-    ''' </summary>
-    Friend Function Edit_Value(ByVal VarID As Integer, ByVal ArrayID As Integer, ByVal NewText As String) As String
-        Dim Cell As DataGridViewCell = Find_Cell(VarID, ArrayID)
-        If Cell Is Nothing Then Return ""
-        Dim Shown As String = Store_Value(CStr(Cell.Value), NewText, VarID, ArrayID)
-        cVariables.AfterEdit_Action(VarID, Me.GroupID, ArrayID, FormID)
-        Return Shown
-    End Function
 
     '****************************************************************************************************************************************
     '   Grid Routines

@@ -14,14 +14,22 @@ Public Class DataTests
         My.Forms.frmTreeGrid.grid.Select(r, 9, r, 9)
     End Sub
 
-    ''' <summary>Types Text into the cell of VarID (record ArrayID) of an input form and leaves the cell.</summary>
-    Friend Shared Function Type_In(ByVal Form As frmInput, ByVal VarID As Integer, ByVal ArrayID As Integer, ByVal Text As String) As List(Of String)
-        Dim Cell As DataGridViewCell = Nothing
+    Private Shared Function Find_Cell(ByVal Form As frmInput, ByVal VarID As Integer, ByVal ArrayID As Integer) As DataGridViewCell
         For Each Row As DataGridViewRow In Form.grid.Rows
             For Each c As DataGridViewCell In Row.Cells
-                If c.Tag IsNot Nothing AndAlso Field(c.Tag, "VarID") = VarID AndAlso Field(c.Tag, "ArrayID") = ArrayID Then Cell = c
+                If c.Tag IsNot Nothing AndAlso Field(c.Tag, "VarID") = VarID AndAlso Field(c.Tag, "ArrayID") = ArrayID Then Return c
             Next
         Next
+        Return Nothing
+    End Function
+
+    Friend Shared Function Shown_Text(ByVal Form As frmInput, ByVal VarID As Integer, Optional ByVal ArrayID As Integer = 0) As String
+        Return CStr(Find_Cell(Form, VarID, ArrayID).Value)
+    End Function
+
+    ''' <summary>Types Text into the cell of VarID (record ArrayID) of an input form and leaves the cell.</summary>
+    Friend Shared Function Type_In(ByVal Form As frmInput, ByVal VarID As Integer, ByVal ArrayID As Integer, ByVal Text As String) As List(Of String)
+        Dim Cell As DataGridViewCell = Find_Cell(Form, VarID, ArrayID)
         Return Answer_Dialogs(
             Sub()
                 Form.grid.CurrentCell = Cell
@@ -51,6 +59,13 @@ Public Class DataTests
             Dim Seen = Type_In(frmLayer, kLayer_Thickness, 0, "abc")
             Assert.Contains(Seen, Function(s) s.Contains("beyond the input range"))
             Assert.Equal(12.0, CDbl(cVariables.Get_Base_Variable(kLayer_Thickness, Layer)))
+
+            ' The units box of the toolbar shows every form in the other units.
+            Dim Units_Box = Main_Form.Controls.OfType(Of ToolStrip).SelectMany(Function(t) t.Items.OfType(Of ToolStripComboBox)).First(Function(c) c.Items.Contains("SI"))
+            Units_Box.SelectedItem = "Customary US"
+            Assert.Equal("39.37", Shown_Text(frmLayer, kLayer_Thickness))
+            Units_Box.SelectedItem = "SI"
+            Assert.Equal("12.00", Shown_Text(frmLayer, kLayer_Thickness))
         Finally
             Application_Mode = "DEMO"
         End Try
