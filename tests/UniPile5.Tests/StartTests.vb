@@ -1,14 +1,16 @@
 Public Class StartTests
 
     <Fact>
-    Public Sub Initialize_Main_Application_Builds_Menu_Toolbars_And_New_Project()
+    Public Sub The_Start_Builds_Menu_Toolbars_Tree_And_Status_Bar()
         Start_Program()
         Assert.False(MyApp.Crash)
+        ' The program takes its command line as a project to open: here that is the test runner's own.
+        Assert.All(Start_Dialogs, Sub(s) Assert.StartsWith("Open Project: Can't accessed UniPile5.Tests.dll", s))
         Assert.Single(Main_Form.Controls.OfType(Of MenuStrip))
         Assert.Equal(2, Main_Form.Controls.OfType(Of ToolStrip).Count(Function(t) Not TypeOf t Is MenuStrip AndAlso Not TypeOf t Is StatusStrip))
-        Assert.Single(Main_Form.Controls.OfType(Of StatusStrip))
-        Assert.Equal(TreeInfo(0).Count, My.Forms.frmTreeGrid.grid.Rows.Count)
-        Assert.Equal("General", My.Forms.frmTreeGrid.grid(0, "Text"))
+        Assert.Equal(TreeInfo(0).Count, Start_Tree.Count)
+        Assert.Equal("General", Start_Tree(0))
+        Assert.Contains("DEMO " & My.Application.Info.Version.ToString, Start_Status)
     End Sub
 
 End Class
