@@ -35,6 +35,22 @@ Public Class ProjectTests
     End Sub
 
     <Fact>
+    Public Sub Closing_The_Main_Window_Asks_To_Save_And_Cancel_Keeps_It_Open()
+        Start_Program()
+        Application_Mode = "PROFESSIONAL"
+        Save_Marker = True
+        Try
+            Dim Seen = Answer_Dialogs(Sub() Main_Form.Close(), "Cancel")
+            Assert.Contains(Seen, Function(s) s.Contains("Some data have changed.  Do you want to save"))
+            Assert.True(Main_Form.Visible)
+            Assert.Equal("Exit_Application(): Cancel", cAdmin.AppLog(cAdmin.AppLog.Count - 1))
+        Finally
+            Application_Mode = "DEMO"
+            Save_Marker = False
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Demo_Mode_Disables_Saving()
         Start_Program()
         Dim Seen = Answer_Dialogs(Sub() Perform_Menu_Action("Save_Project_As", -1))
