@@ -5,15 +5,16 @@
 ''' </summary>
 Friend Module Program_Start
     Private Started As Boolean = False
+    Private Program_Culture As Globalization.CultureInfo
     ''' <summary>The dialogs the start showed, each as "caption: message".</summary>
     Friend Start_Dialogs As List(Of String)
     ''' <summary>The texts of the data tree's rows and of the status bar right after the start.</summary>
     Friend Start_Tree, Start_Status As List(Of String)
 
     Friend Sub Start_Program()
-        ' Tests may run on other threads than the start: each gets the writable culture the start sets up.
+        ' Tests may run on other threads than the start: each gets the culture the start set up.
         If Started Then
-            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo(User_Culture)
+            Threading.Thread.CurrentThread.CurrentCulture = Program_Culture
             Return
         End If
         Started = True
@@ -23,6 +24,7 @@ Friend Module Program_Start
                                            Main_Form.Show()
                                            Application.DoEvents()
                                        End Sub)
+        Program_Culture = Threading.Thread.CurrentThread.CurrentCulture
         Dim Tree = My.Forms.frmTreeGrid.grid
         Start_Tree = Enumerable.Range(0, Tree.Rows.Count).Select(Function(r) CStr(Tree(r, "Text"))).ToList
         Start_Status = Main_Form.Controls.OfType(Of StatusStrip).SelectMany(Function(s) s.Items.Cast(Of ToolStripItem)).Select(Function(i) i.Text).ToList

@@ -1,0 +1,75 @@
+Public Class AnalysisTests
+    Const Layer_1 As Integer = 1001, Pile As Integer = 1002
+
+    ''' <summary>
+    ''' Two layers (10 m at 1800 kg/m3, 20 m at 2000 kg/m3), water at the surface, a uniform pile
+    ''' 20 m long, the Static method; the analysis may run past DEMO's limit.
+    ''' </summary>
+    Private Sub Make_Project()
+        Start_Program()
+        cData_Action.New_Project("", False)
+        Application_Mode = "PROFESSIONAL"
+        With cVariables
+            .Set_Base_Variable(10, kLayer_Thickness, Layer_1)
+            .Set_Base_Variable(1800, kLayer_Density_top, Layer_1)
+            .Set_Base_Variable(1800, kLayer_Density_bot, Layer_1)
+            Dim Layer_2 As Integer = cData_Action.Add_New_Set_Of_Data("Soil Layer", "Layer 2")
+            .Set_Base_Variable(20, kLayer_Thickness, Layer_2)
+            .Set_Base_Variable(2000, kLayer_Density_top, Layer_2)
+            .Set_Base_Variable(2000, kLayer_Density_bot, Layer_2)
+            My.Forms.frmTreeGrid.Update_LayerInfo_Array()
+            .Set_Base_Variable("Hydrostatic", kPore_Type, kGroup_Initial_Pore)
+            .Set_Base_Variable(0, kPore_GWT, kGroup_Initial_Pore)
+            .Set_Base_Variable(0, kAnalysis_Period, kGroup_Settings)
+            .Set_Base_Variable("Uniform", 814, Pile)
+            .Set_Base_Variable(20, 815, Pile)
+            .Set_Base_Variable(800, 807, Pile)
+            .Set_Base_Variable("Static", kResistance_Method, kGroup_Settings)
+        End With
+    End Sub
+
+    Private Function Analyze() As List(Of String)
+        Return Answer_Dialogs(Sub() Perform_Menu_Action("Analyze", 0))
+    End Function
+
+    ''' <summary>The result row of a table at a depth in metres.</summary>
+    Private Function Row_At(ByVal Depths() As Integer, ByVal Depth As Double) As Integer
+        Return Array.IndexOf(Depths, CInt(Depth * 100000), 1)
+    End Function
+
+    <Fact>
+    Public Sub Demo_Mode_Analyzes_Only_The_Example_Files()
+        Start_Program()
+        cData_Action.New_Project("", False)
+        Assert.Contains(Analyze(), Function(s) s.Contains("ONLY THE EXAMPLE FILES"))
+    End Sub
+
+    <Fact>
+    Public Sub Effective_Stress_And_Toe_Resistance_Follow_From_The_Layers()
+        Make_Project()
+        Try
+            Assert.Empty(Analyze())
+            Dim Depths() As Integer = cUser_Results.Get_Results_Stress_Eff()
+            ' (1800 - 1000) x 9.81 x 10 and that plus (2000 - 1000) x 9.81 x 20, in kPa.
+            Assert.Equal("78.5", Results(Row_At(Depths, 10), 4))
+            Assert.Equal("274.7", Results(Row_At(Depths, 30), 4))
+            cUser_Results.Get_Results_Toe_Resistance()
+            Assert.Equal("176.6", Results(1, 2))
+            Assert.Equal("5297.4", Results(1, 19))
+        Finally
+            Application_Mode = "DEMO"
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub A_Pile_Longer_Than_The_Soil_Is_Not_Analyzed()
+        Make_Project()
+        Try
+            cVariables.Set_Base_Variable(40, 815, Pile)
+            Assert.Contains(Analyze(), Function(s) s.Contains("Pile embedment is deeper than soil profile"))
+        Finally
+            Application_Mode = "DEMO"
+        End Try
+    End Sub
+
+End Class
