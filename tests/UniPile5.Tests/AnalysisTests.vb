@@ -1,5 +1,6 @@
 Public Class AnalysisTests
     Const Layer_1 As Integer = 1001, Pile As Integer = 1002
+    Const Folder As String = "/tmp/UniPile5.Tests/"
 
     ''' <summary>
     ''' Two layers (10 m at 1800 kg/m3, 20 m at 2000 kg/m3), water at the surface, a uniform pile
@@ -67,6 +68,39 @@ Public Class AnalysisTests
         Try
             cVariables.Set_Base_Variable(40, 815, Pile)
             Assert.Contains(Analyze(), Function(s) s.Contains("Pile embedment is deeper than soil profile"))
+        Finally
+            Application_Mode = "DEMO"
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Result_Windows_Chart_And_Exports_Show_The_Analysis()
+        Make_Project()
+        Try
+            Analyze()
+            For Each Window In {"Summary", "Stress_Eff", "Stress_Total", "Shaft_Resistance", "Toe_Resistance", "Pile_Resistance",
+                                "Residual_Load", "Neutral_Plane", "Embedment", "Settlement", "Head_Down_Test", "O_Cell_Test", "Pile_Profile"}
+                Assert.Empty(Answer_Dialogs(Sub() Perform_Menu_Action(Window, 0)))
+            Next
+
+            Perform_Menu_Action("Stress_Eff", 0)
+            Answer_Dialogs(Sub() Perform_Menu_Action("Export_Results", -1), Folder & "Stress.txt")
+            Assert.Contains(",78.5,", File.ReadAllText(Folder & "Stress.txt"))
+
+            Perform_Menu_Action("Chart_Results", 0)
+            Dim Series = My.Forms.frmChart.cChart.ChartGroups(0).ChartData.SeriesList.Items
+            ' The chart holds the table's effective stress against depth.
+            Dim Effective = Series.First(Function(c) c.Label = "Effective Stress (Initial)")
+            Assert.Equal(78.5, Effective.X.Values(Array.IndexOf(Effective.Y.Values, 10.0)))
+            Answer_Dialogs(Sub() Perform_Menu_Action("Export_Chart", -1), Folder & "Chart.bmp")
+            Using Picture = Image.FromFile(Folder & "Chart.bmp")
+                Assert.True(Picture.Width > 100)
+            End Using
+
+            Answer_Dialogs(Sub() Perform_Menu_Action("Export_All_Results", -1), Folder & "All.xls")
+            Using Stream = File.OpenRead(Folder & "All.xls")
+                Assert.True(New NPOI.HSSF.UserModel.HSSFWorkbook(Stream).NumberOfSheets >= 8)
+            End Using
         Finally
             Application_Mode = "DEMO"
         End Try
