@@ -135,6 +135,9 @@ Public Class frmCad
                 PageRight = PageSettings.PrintableArea.Height
                 PageBottom = PageSettings.PrintableArea.Width
             End If
+            ' Mono leaves PrintableArea empty (its hard margins are 0): the paper is the printable area.
+            If PageRight = 0 Then PageRight = If(PageSettings.Landscape, PageSettings.PaperSize.Height, PageSettings.PaperSize.Width)
+            If PageBottom = 0 Then PageBottom = If(PageSettings.Landscape, PageSettings.PaperSize.Width, PageSettings.PaperSize.Height)
 
             ' Margins are made relative to the hard margin, where the page graphics start.
             Margins(1) = CInt(Printer_Settings(1)) - Printer.DefaultPageSettings.HardMarginX

@@ -1082,6 +1082,9 @@ Public Class frmChart
             PrintWidth = CInt(PS.PrintableArea.Height)
             PrintHeight = CInt(PS.PrintableArea.Width)
         End If
+        ' Mono leaves PrintableArea empty (its hard margins are 0): the paper is the printable area.
+        If PrintWidth = 0 Then PrintWidth = If(PS.Landscape, PS.PaperSize.Height, PS.PaperSize.Width)
+        If PrintHeight = 0 Then PrintHeight = If(PS.Landscape, PS.PaperSize.Width, PS.PaperSize.Height)
 
         ' Get the page marginal offset
         OffsetX = CInt(PrintDoc.DefaultPageSettings.HardMarginX)

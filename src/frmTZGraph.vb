@@ -538,6 +538,9 @@ Public Class frmTZGraph
             PageRight = PageSettings.PrintableArea.Height
             PageBottom = PageSettings.PrintableArea.Width
         End If
+        ' Mono leaves PrintableArea empty (its hard margins are 0): the paper is the printable area.
+        If PageRight = 0 Then PageRight = If(PageSettings.Landscape, PageSettings.PaperSize.Height, PageSettings.PaperSize.Width)
+        If PageBottom = 0 Then PageBottom = If(PageSettings.Landscape, PageSettings.PaperSize.Width, PageSettings.PaperSize.Height)
 
         ' Change the Top/Bottom/Right/Left by the margin difference
         PageLeft = Printer.DefaultPageSettings.HardMarginX

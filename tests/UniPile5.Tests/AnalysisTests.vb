@@ -106,4 +106,32 @@ Public Class AnalysisTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub Convert_Static_Rewrites_The_Layers_After_A_Cone_Method()
+        Make_Project()
+        Try
+            ' A cone sounding to 30 m, in the text form Export_CPT writes and Import_Cone_Data reads.
+            Dim Lines As New List(Of String) From {"General (All data tab delimited)", "Name:" & vbTab & "CPT-2", "Description:" & vbTab & "Uniform sand",
+                "Shoulder Area Ratio, a:" & vbTab & "0.80", "Standard/Cone Penetration Data", "Depth" & vbTab & "qc" & vbTab & "fs" & vbTab & "U2" & vbTab & "N" & vbTab,
+                "m" & vbTab & "MPa" & vbTab & "kPa" & vbTab & "kPa" & vbTab & "-" & vbTab}
+            For k As Integer = 1 To 60
+                Lines.Add((k * 0.5).ToString("0.00") & vbTab & "8.00" & vbTab & "60.0" & vbTab & "20.0" & vbTab & "15" & vbTab)
+            Next
+            File.WriteAllLines(Folder & "Sand.txt", Lines)
+            Answer_Dialogs(Sub() Perform_Menu_Action("Import_Cone_Data", -1), Folder & "Sand.txt", "OK")
+            cVariables.Set_Base_Variable("Eslami & Fellenius (CPTu)", kResistance_Method, kGroup_Settings)
+            Assert.Empty(Analyze())
+            Answer_Dialogs(Sub() Perform_Menu_Action("Convert_Static", 0), "OK", "OK")
+            Assert.Equal("Static", cVariables.Get_Base_Variable(kResistance_Method, kGroup_Settings))
+            For i As Integer = 1 To LayerInfo(0).Count
+                Dim Layer As Integer = LayerInfo(i).GroupID
+                Assert.Equal("Use unit resistance, rt", cVariables.Get_Base_Variable(kLayer_Toe_Method, Layer))
+                Assert.Equal(0.0, CDbl(cVariables.Get_Base_Variable(kLayer_Cohesion_top, Layer)))
+                Assert.Equal(cVariables.Get_Base_Variable(kLayer_Beta_top, Layer), cVariables.Get_Base_Variable(kLayer_Beta_bot, Layer))
+            Next
+        Finally
+            Application_Mode = "DEMO"
+        End Try
+    End Sub
+
 End Class
