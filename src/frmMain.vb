@@ -41,8 +41,12 @@ Public Class frmMain
         Main_Application.Finalize_Main_Application()
     End Sub
 
-    ''' <summary>Exit_Application ends the program when it proceeds; it returns only when the user cancels.</summary>
+    ''' <summary>
+    ''' Closing by the user goes through Exit_Application, which ends the program when it proceeds
+    ''' and returns only when the user cancels. Its own Application.Exit closes the form again.
+    ''' </summary>
     Private Sub frmMain_FormClosing(sender As Object, e As FormClosingEventArgs) Handles MyBase.FormClosing
+        If e.CloseReason = CloseReason.ApplicationExitCall Then Exit Sub
         Exit_Application(False, False)
         e.Cancel = True
     End Sub

@@ -386,7 +386,7 @@ Friend Module xInterface
         Version += My.Application.Info.Version.Major & "."
         Version += My.Application.Info.Version.Minor & "."
         Version += My.Application.Info.Version.Build & "."
-        Version += My.Application.Info.Version.Revision
+        Version += CStr(My.Application.Info.Version.Revision)
         cStatusbar.Set_Statusbar_Label(5, Version, True)
 
     End Sub
