@@ -8,7 +8,10 @@ Public Class StartTests
         Assert.All(Start_Dialogs, Sub(s) Assert.StartsWith("Open Project: Can't accessed UniPile5.Tests.dll", s))
         Assert.Single(Main_Form.Controls.OfType(Of MenuStrip))
         Assert.Equal(2, Main_Form.Controls.OfType(Of ToolStrip).Count(Function(t) Not TypeOf t Is MenuStrip AndAlso Not TypeOf t Is StatusStrip))
-        Assert.Equal(TreeInfo(0).Count, Start_Tree.Count)
+        ' The tree of a new project holds the rows of the shipped template.
+        Dim Template As New DataSet
+        Template.ReadXml(Path.Combine(MyApp.Data_Files_Root, "User Data.Data"))
+        Assert.Equal(Template.Tables("tTree").Rows.Count, Start_Tree.Count)
         Assert.Equal("General", Start_Tree(0))
         Assert.Contains("DEMO " & My.Application.Info.Version.ToString, Start_Status)
     End Sub
