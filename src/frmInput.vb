@@ -585,6 +585,8 @@ Public Class frmInput
 
     Private Sub Print_Page(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintPageEventArgs)
         Dim Area As Rectangle = e.MarginBounds
+        ' Mono's printer graphics places text in points whatever its PageUnit, so there the page is laid out in points.
+        If Type.GetType("Mono.Runtime") IsNot Nothing Then e.Graphics.PageUnit = GraphicsUnit.Point : Area = New Rectangle(CInt(Area.X * 0.72), CInt(Area.Y * 0.72), CInt(Area.Width * 0.72), CInt(Area.Height * 0.72))
         Dim Title_Font As New Font(FontName, 12, FontStyle.Bold)
         Dim Body_Font As New Font(FontName, 9, FontStyle.Regular)
         Dim Bold_Font As New Font(FontName, 9, FontStyle.Bold)

@@ -101,6 +101,16 @@ Public Class AnalysisTests
             Using Stream = File.OpenRead(Folder & "All.xls")
                 Assert.True(New NPOI.HSSF.UserModel.HSSFWorkbook(Stream).NumberOfSheets >= 8)
             End Using
+
+            ' The group box of the toolbar narrows the total stresses to one layer's weight.
+            Perform_Menu_Action("Stress_Total", 0)
+            Dim Group_Box = Main_Form.Controls.OfType(Of ToolStrip).SelectMany(Function(t) t.Items.OfType(Of ToolStripComboBox)).First(Function(c) c.Name = "cboGroup")
+            Group_Box.SelectedItem = "Layer 2"
+            Answer_Dialogs(Sub() Perform_Menu_Action("Export_Results", -1), Folder & "Layer2.txt")
+            Dim Layer_2 As String = File.ReadAllText(Folder & "Layer2.txt")
+            Assert.Contains(vbLf & "5.00,0.0" & vbLf, Layer_2)
+            Assert.Contains(vbLf & "10.50,9.8" & vbLf, Layer_2)
+            Group_Box.SelectedItem = "All Layers"
         Finally
             Application_Mode = "DEMO"
         End Try
