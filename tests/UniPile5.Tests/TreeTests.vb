@@ -62,4 +62,16 @@ Public Class TreeTests
         Assert.True(Tree.Rows(First).Visible)
     End Sub
 
+    <Fact>
+    Public Sub Clear_All_Hides_The_Windows_And_Edit_Data_Shows_The_Selected_One()
+        Start_Program()
+        cData_Action.New_Project("", False)
+        Click_Row(Rows_Of("frmLayer")(0))
+        Assert.True(frmLayer.Visible)
+        Act("Clear_All")
+        Assert.False(frmLayer.Visible)
+        Act("Edit_Data")
+        Assert.True(frmLayer.Visible)
+    End Sub
+
 End Class
