@@ -73,4 +73,18 @@ Public Class DataTests
         Assert.Contains(Refused, Function(s) s.Contains("DEMO mode"))
     End Sub
 
+    <Fact>
+    Public Sub A_Function_Node_Shows_Its_Form_Beside_The_Graph_Of_The_Function()
+        Start_Program()
+        cData_Action.New_Project("", False)
+        Click_Node("frmFunction")
+        Assert.True(frmFunction.Visible)
+        Assert.True(My.Forms.frmTZGraph.Visible)
+        Dim Curve = My.Forms.frmTZGraph.cChart.ChartGroups(0).ChartData.SeriesList.Items.First
+        ' The mobilized resistance grows from nothing with the movement.
+        Assert.True(Curve.Y.Length > 1)
+        Assert.Equal(0.0, Curve.Y.Values(0))
+        Assert.True(Curve.Y.Values.Zip(Curve.Y.Values.Skip(1), Function(a, b) b >= a).All(Function(Rising) Rising))
+    End Sub
+
 End Class
