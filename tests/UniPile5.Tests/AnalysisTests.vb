@@ -6,7 +6,7 @@ Public Class AnalysisTests
     ''' Two layers (10 m at 1800 kg/m3, 20 m at 2000 kg/m3), water at the surface, a uniform pile
     ''' 20 m long, the Static method; the analysis may run past DEMO's limit.
     ''' </summary>
-    Private Sub Make_Project()
+    Friend Shared Sub Make_Project()
         Start_Program()
         cData_Action.New_Project("", False)
         Application_Mode = "PROFESSIONAL"
@@ -29,7 +29,7 @@ Public Class AnalysisTests
         End With
     End Sub
 
-    Private Function Analyze() As List(Of String)
+    Friend Shared Function Analyze() As List(Of String)
         Return Answer_Dialogs(Sub() Perform_Menu_Action("Analyze", 0))
     End Function
 
