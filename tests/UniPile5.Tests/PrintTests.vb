@@ -33,4 +33,13 @@ Public Class PrintTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub Printer_Setup_Lists_The_Installed_Printers()
+        Start_Program()
+        ' The installed printer (CUPS's PDF printer here) is listed and chosen.
+        Dim Chosen As String = ""
+        Answer_Dialogs(Sub() Chosen = cPrinting.Printer_Setup(), "Select")
+        Assert.Equal("PDF", Chosen)
+    End Sub
+
 End Class
