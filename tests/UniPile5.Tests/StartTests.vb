@@ -14,6 +14,10 @@ Public Class StartTests
         Assert.Equal(Template.Tables("tTree").Rows.Count, Start_Tree.Count)
         Assert.Equal("General", Start_Tree(0))
         Assert.Contains("DEMO " & My.Application.Info.Version.ToString, Start_Status)
+        ' The developer rows stay hidden outside DevMode.
+        Dim Items = Main_Form.Controls.OfType(Of MenuStrip).Single.Items.OfType(Of ToolStripMenuItem).SelectMany(Function(m) m.DropDownItems.OfType(Of ToolStripMenuItem)).ToList
+        Assert.Contains(Items, Function(i) i.Name = "Analyze")
+        Assert.DoesNotContain(Items, Function(i) i.Name = "Set_Demo_Switch" AndAlso i.Available)
     End Sub
 
 End Class
