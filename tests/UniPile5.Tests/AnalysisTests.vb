@@ -92,6 +92,9 @@ Public Class AnalysisTests
             ' The chart holds the table's effective stress against depth.
             Dim Effective = Series.First(Function(c) c.Label = "Effective Stress (Initial)")
             Assert.Equal(78.5, Effective.X.Values(Array.IndexOf(Effective.Y.Values, 10.0)))
+            ' Chart Options lists the chart's series.
+            Dim Options_Button = My.Forms.frmChart.Controls.OfType(Of ToolStrip).SelectMany(Function(t) t.Items.OfType(Of ToolStripButton)).First(Function(b) b.Name = "Chart_Options")
+            Assert.Contains("Effective Stress (Initial)", Assert.Single(Answer_Dialogs(Sub() Options_Button.PerformClick(), "Cancel")))
             Answer_Dialogs(Sub() Perform_Menu_Action("Export_Chart", -1), Folder & "Chart.bmp")
             Using Picture = Image.FromFile(Folder & "Chart.bmp")
                 Assert.True(Picture.Width > 100)

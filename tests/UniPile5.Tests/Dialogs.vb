@@ -49,9 +49,9 @@ Friend Module Dialogs
         Return Parent.Controls.Cast(Of Control).SelectMany(Function(c) {c}.Concat(All_Controls(c)))
     End Function
 
-    ''' <summary>Labels' and text boxes' texts, or for Mono's message box its message field.</summary>
+    ''' <summary>Labels', text boxes' and check boxes' texts, or for Mono's message box its message field.</summary>
     Private Function Message_Of(ByVal Dialog As Form) As String
-        Dim Texts = All_Controls(Dialog).Where(Function(c) TypeOf c Is Label OrElse TypeOf c Is TextBoxBase).Select(Function(c) c.Text).ToList
+        Dim Texts = All_Controls(Dialog).Where(Function(c) TypeOf c Is Label OrElse TypeOf c Is TextBoxBase OrElse TypeOf c Is CheckBox).Select(Function(c) c.Text).ToList
         For Each Field In Dialog.GetType.GetFields(BindingFlags.Instance Or BindingFlags.NonPublic)
             If Field.FieldType Is GetType(String) Then Texts.Add(CStr(Field.GetValue(Dialog)))
         Next
