@@ -87,4 +87,29 @@ Public Class DataTests
         Assert.True(Curve.Y.Values.Zip(Curve.Y.Values.Skip(1), Function(a, b) b >= a).All(Function(Rising) Rising))
     End Sub
 
+    <Fact>
+    Public Sub Depth_Points_Are_Added_Edited_And_Deleted_As_Records()
+        Start_Program()
+        cData_Action.New_Project("", False)
+        Click_Node("frmMeshZ")
+        Dim Points As Integer = CInt(cVariables.Get_Base_Variable(923, kGroup_MeshZ))
+        frmMeshZ.btnInsert_Below.PerformClick()
+        frmMeshZ.btnInsert_Below.PerformClick()
+        Application.DoEvents()
+        Assert.Equal(Points + 2, CInt(cVariables.Get_Base_Variable(923, kGroup_MeshZ)))
+        Application_Mode = "PROFESSIONAL"
+        Try
+            Type_In(frmMeshZ, 924, Points + 2, "7.5")
+        Finally
+            Application_Mode = "DEMO"
+        End Try
+        Assert.Contains("7.5", Enumerable.Range(1, Points + 2).Select(Function(i) cVariables.Get_Base_Variable(924, kGroup_MeshZ, i)))
+        ' A record is deleted, but never the last one.
+        For Each Deleted In {Points + 1, Points + 1}
+            frmMeshZ.grid.CurrentCell = frmMeshZ.grid.Rows.Cast(Of DataGridViewRow).Last.Cells(1)
+            Answer_Dialogs(Sub() frmMeshZ.btnDelete_Record.PerformClick(), "Yes", "Yes")
+            Assert.Equal(Deleted, CInt(cVariables.Get_Base_Variable(923, kGroup_MeshZ)))
+        Next
+    End Sub
+
 End Class
