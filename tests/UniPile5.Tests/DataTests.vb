@@ -1,17 +1,8 @@
 Public Class DataTests
 
-    Private Function Tree_Row(ByVal frmName As String) As Integer
-        Dim Tree = My.Forms.frmTreeGrid.grid
-        For r As Integer = 0 To Tree.Rows.Count - 1
-            If CStr(Tree(r, "frmName")) = frmName Then Return r
-        Next
-        Return -1
-    End Function
-
-    ''' <summary>Clicks the tree node that shows the form frmName.</summary>
+    ''' <summary>Clicks the first tree node that shows the form frmName.</summary>
     Friend Sub Click_Node(ByVal frmName As String)
-        Dim r As Integer = Tree_Row(frmName)
-        My.Forms.frmTreeGrid.grid.Select(r, 9, r, 9)
+        Click_Tree_Row(Tree_Rows(frmName)(0))
     End Sub
 
     Private Shared Function Find_Cell(ByVal Form As frmInput, ByVal VarID As Integer, ByVal ArrayID As Integer) As DataGridViewCell

@@ -35,4 +35,15 @@ Friend Module Program_Start
             Return My.Forms.frmMain
         End Get
     End Property
+
+    ''' <summary>The rows of the data tree that show the form frmName.</summary>
+    Friend Function Tree_Rows(ByVal frmName As String) As List(Of Integer)
+        Dim Tree = My.Forms.frmTreeGrid.grid
+        Return Enumerable.Range(0, Tree.Rows.Count).Where(Function(r) CStr(Tree(r, "frmName")) = frmName).ToList
+    End Function
+
+    ''' <summary>Clicks a row of the data tree, as the user selects a node.</summary>
+    Friend Sub Click_Tree_Row(ByVal r As Integer)
+        My.Forms.frmTreeGrid.grid.Select(r, 9, r, 9)
+    End Sub
 End Module

@@ -1,14 +1,6 @@
 Public Class TreeTests
     Private ReadOnly Tree As C1.Win.C1FlexGrid.C1FlexGrid = My.Forms.frmTreeGrid.grid
 
-    Private Function Rows_Of(ByVal frmName As String) As List(Of Integer)
-        Return Enumerable.Range(0, Tree.Rows.Count).Where(Function(r) CStr(Tree(r, "frmName")) = frmName).ToList
-    End Function
-
-    Private Sub Click_Row(ByVal r As Integer)
-        Tree.Select(r, 9, r, 9)
-    End Sub
-
     Private Function Act(ByVal Action As String, ParamArray Answers() As String) As List(Of String)
         Return Answer_Dialogs(Sub() Perform_Menu_Action(Action, -1), Answers)
     End Function
@@ -17,35 +9,35 @@ Public Class TreeTests
     Public Sub Layers_Are_Added_Copied_Pasted_And_Deleted_Within_The_Rules()
         Start_Program()
         cData_Action.New_Project("", False)
-        Click_Row(Rows_Of("frmLayer")(0))
+        Click_Tree_Row(Tree_Rows("frmLayer")(0))
         Assert.Contains(Act("Delete_Node"), Function(s) s.Contains("Cannot delete last soil layer"))
 
         Act("Add_Node")
         Assert.Equal(2, LayerInfo(0).Count)
-        Assert.Equal(2, Rows_Of("frmLayer").Count)
+        Assert.Equal(2, Tree_Rows("frmLayer").Count)
 
-        Click_Row(Rows_Of("frmLayer")(0))
+        Click_Tree_Row(Tree_Rows("frmLayer")(0))
         Assert.Contains(Act("Paste"), Function(s) s.Contains("Data buffer is empty"))
         Act("Copy")
         Assert.Contains(Act("Paste"), Function(s) s.Contains("into itself"))
-        Click_Row(Rows_Of("frmLayer")(1))
+        Click_Tree_Row(Tree_Rows("frmLayer")(1))
         Act("Paste", "Yes")
-        Dim Source_Name As String = CStr(Tree(Rows_Of("frmLayer")(0), "Text"))
-        Assert.Equal(Source_Name & " (Copy)", CStr(Tree(Rows_Of("frmLayer")(1), "Text")))
+        Dim Source_Name As String = CStr(Tree(Tree_Rows("frmLayer")(0), "Text"))
+        Assert.Equal(Source_Name & " (Copy)", CStr(Tree(Tree_Rows("frmLayer")(1), "Text")))
 
         Act("Delete_Node", "Yes", "Yes")
         Assert.Equal(1, LayerInfo(0).Count)
-        Assert.Single(Rows_Of("frmLayer"))
+        Assert.Single(Tree_Rows("frmLayer"))
     End Sub
 
     <Fact>
     Public Sub Next_Previous_Move_And_Collapse_Walk_The_Tree()
         Start_Program()
         cData_Action.New_Project("", False)
-        Dim First As Integer = Rows_Of("frmLayer")(0)
-        Click_Row(First)
+        Dim First As Integer = Tree_Rows("frmLayer")(0)
+        Click_Tree_Row(First)
         Act("Add_Node")
-        Click_Row(First)
+        Click_Tree_Row(First)
         Act("Next")
         Assert.Equal(First + 1, Tree.Row)
         Act("Previous")
@@ -53,9 +45,9 @@ Public Class TreeTests
 
         Dim Name As String = CStr(Tree(First, "Text"))
         Act("Move_Dn")
-        Assert.Equal(Name, CStr(Tree(Rows_Of("frmLayer")(1), "Text")))
+        Assert.Equal(Name, CStr(Tree(Tree_Rows("frmLayer")(1), "Text")))
 
-        Click_Row(First - 1)
+        Click_Tree_Row(First - 1)
         Act("Collapse")
         Assert.False(Tree.Rows(First).Visible)
         Act("Expand")
@@ -66,7 +58,7 @@ Public Class TreeTests
     Public Sub Clear_All_Hides_The_Windows_And_Edit_Data_Shows_The_Selected_One()
         Start_Program()
         cData_Action.New_Project("", False)
-        Click_Row(Rows_Of("frmLayer")(0))
+        Click_Tree_Row(Tree_Rows("frmLayer")(0))
         Assert.True(frmLayer.Visible)
         Act("Clear_All")
         Assert.False(frmLayer.Visible)
