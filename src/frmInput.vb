@@ -162,12 +162,9 @@ Public Class frmInput
         Dim Was_Loading As Boolean = Loading
         Loading = True
         Try
-            For Each Row As DataGridViewRow In grid.Rows
-                For Each Cell As DataGridViewCell In Row.Cells
-                    Dim Info As clsCellInfo = TryCast(Cell.Tag, clsCellInfo)
-                    If Info Is Nothing Then Continue For
-                    If Info.VarID = VarID And Info.ArrayID = ArrayID Then Set_Cell_Value(Cell, CStr(Value))
-                Next
+            For Each Cell As DataGridViewCell In Variable_Cells()
+                Dim Info As clsCellInfo = Cell.Tag
+                If Info.VarID = VarID And Info.ArrayID = ArrayID Then Set_Cell_Value(Cell, CStr(Value))
             Next
         Finally
             Loading = Was_Loading
@@ -359,12 +356,9 @@ Public Class frmInput
         Dim Was_Loading As Boolean = Loading
         Loading = True
         Try
-            For Each Row As DataGridViewRow In grid.Rows
-                For Each Cell As DataGridViewCell In Row.Cells
-                    Dim Info As clsCellInfo = TryCast(Cell.Tag, clsCellInfo)
-                    If Info Is Nothing Then Continue For
-                    Set_Cell_Value(Cell, cVariables.Get_Validated_Variable(Info.VarID, Me.GroupID, Info.ArrayID, DatasetID))
-                Next
+            For Each Cell As DataGridViewCell In Variable_Cells()
+                Dim Info As clsCellInfo = Cell.Tag
+                Set_Cell_Value(Cell, cVariables.Get_Validated_Variable(Info.VarID, Me.GroupID, Info.ArrayID, DatasetID))
             Next
         Finally
             Loading = Was_Loading
@@ -382,13 +376,19 @@ Public Class frmInput
         Cell.Value = Value
     End Sub
 
-    Private Function Find_Cell(ByVal VarID As Integer, ByVal ArrayID As Integer) As DataGridViewCell
+    ''' <summary>The cells that show a variable (their Tag is a clsCellInfo), row by row.</summary>
+    Private Iterator Function Variable_Cells() As IEnumerable(Of DataGridViewCell)
         For Each Row As DataGridViewRow In grid.Rows
             For Each Cell As DataGridViewCell In Row.Cells
-                Dim Info As clsCellInfo = TryCast(Cell.Tag, clsCellInfo)
-                If Info Is Nothing Then Continue For
-                If Info.VarID = VarID And Info.ArrayID = ArrayID Then Return Cell
+                If TypeOf Cell.Tag Is clsCellInfo Then Yield Cell
             Next
+        Next
+    End Function
+
+    Friend Function Find_Cell(ByVal VarID As Integer, ByVal ArrayID As Integer) As DataGridViewCell
+        For Each Cell As DataGridViewCell In Variable_Cells()
+            Dim Info As clsCellInfo = Cell.Tag
+            If Info.VarID = VarID And Info.ArrayID = ArrayID Then Return Cell
         Next
         Return Nothing
     End Function

@@ -5,22 +5,13 @@ Public Class DataTests
         Click_Tree_Row(Tree_Rows(frmName)(0))
     End Sub
 
-    Private Shared Function Find_Cell(ByVal Form As frmInput, ByVal VarID As Integer, ByVal ArrayID As Integer) As DataGridViewCell
-        For Each Row As DataGridViewRow In Form.grid.Rows
-            For Each c As DataGridViewCell In Row.Cells
-                If c.Tag IsNot Nothing AndAlso Field(c.Tag, "VarID") = VarID AndAlso Field(c.Tag, "ArrayID") = ArrayID Then Return c
-            Next
-        Next
-        Return Nothing
-    End Function
-
     Friend Shared Function Shown_Text(ByVal Form As frmInput, ByVal VarID As Integer, Optional ByVal ArrayID As Integer = 0) As String
-        Return CStr(Find_Cell(Form, VarID, ArrayID).Value)
+        Return CStr(Form.Find_Cell(VarID, ArrayID).Value)
     End Function
 
     ''' <summary>Types Text into the cell of VarID (record ArrayID) of an input form and leaves the cell.</summary>
     Friend Shared Function Type_In(ByVal Form As frmInput, ByVal VarID As Integer, ByVal ArrayID As Integer, ByVal Text As String) As List(Of String)
-        Dim Cell As DataGridViewCell = Find_Cell(Form, VarID, ArrayID)
+        Dim Cell As DataGridViewCell = Form.Find_Cell(VarID, ArrayID)
         Return Answer_Dialogs(
             Sub()
                 Form.grid.CurrentCell = Cell
@@ -29,11 +20,6 @@ Public Class DataTests
                 Form.grid.EndEdit()
                 Application.DoEvents()
             End Sub)
-    End Function
-
-    Private Shared Function Field(ByVal Info As Object, ByVal Name As String) As Integer
-        Dim Member = Info.GetType.GetField(Name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
-        Return If(Member Is Nothing, -1, CInt(Member.GetValue(Info)))
     End Function
 
     <Fact>
