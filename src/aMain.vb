@@ -58,8 +58,9 @@ Public Class aMain
             s += ex.Message
             s += vbCrLf
             s += ex.Source
-            ' The error is only shown, not rethrown, so startup goes on after it.
+            ' The error is shown, not rethrown, and Crash is set so Finalize_Main_Application ends.
             MsgBox(s, MsgBoxStyle.Information, "Unknown Error")
+            Crash = True
         End Try
     End Sub
     Friend Sub Finalize_Main_Application()
