@@ -213,6 +213,7 @@ Public Class cAdmin
         Dim DPI_Y As Single
         DPI_X = OtherForm_Graphics.DpiX
         DPI_Y = OtherForm_Graphics.DpiY
+        OtherForm_Graphics.Dispose()
         DPI_Correction = DPI_X / 96
         'add monitor information to the AppLog
         'user DPI
