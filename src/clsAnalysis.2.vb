@@ -158,8 +158,12 @@ Partial Public Class clsAnalysis
             ' The first user-defined depth must be exactly 0, and each later depth must be at
             ' least the one before it. For example, 0, 5, 5, 8 passes, while 0, 5, 3 or 1, 5, 8
             ' fails.
-            PileHeadType(1) = cVariables.Get_Base_Variable(825, PileID, 1, 1)
-            If PileHeadType(1) <> 0 Then Check_Similar_Conditions = False
+            If UserDefinedCount < 1 Then
+                Check_Similar_Conditions = False
+            Else
+                PileHeadType(1) = cVariables.Get_Base_Variable(825, PileID, 1, 1)
+                If PileHeadType(1) <> 0 Then Check_Similar_Conditions = False
+            End If
 
             For j = 2 To UserDefinedCount
                 PileHeadType(j) = cVariables.Get_Base_Variable(825, PileID, j, 1)
