@@ -273,6 +273,7 @@ Partial Public Class clsAnalysis
                 Case 3
                     Z = cVariables.Get_Base_Variable(622, iLayer, 0, 1) * 100000.0
                     MeshZTemp.Add(Z)
+                    MeshTTemp.Add(CInt(DataInfo(i).Time))
             End Select
         Next i
         Cancel = frmProgress.Update_Progress(False)
