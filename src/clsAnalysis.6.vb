@@ -276,9 +276,9 @@ Partial Public Class clsAnalysis
             'Estimate Residual_Load values
             '
             If LoopID = nLoops Then
-                ' CInt rounds to a whole mesh unit. The equality tests below only hit a node whose
-                ' Z equals that rounded value exactly; otherwise Base_Rt_Z and Transition_Z stay
-                ' 0.
+                ' CInt rounds to a whole mesh unit. Base_Rt_Z takes the deepest node at or above
+                ' that rounded value. The transition test only hits a node whose Z equals its
+                ' rounded value exactly; otherwise Transition_Z stays 0.
                 Embedment_Z = CInt(RNP_Depth * 100000)
                 Transition_Rt_Z = CInt(Transition_Depth * 100000)
                 Base_Rt_Z = 0
@@ -296,7 +296,7 @@ Partial Public Class clsAnalysis
                         Residual_Load(ZID) = RuRs(ZID)
                     End If
                     If MeshInfo(ZID).Z = Transition_Rt_Z Then Transition_Z = ZID
-                    If MeshInfo(ZID).Z = Embedment_Z Then Base_Rt_Z = ZID
+                    If MeshInfo(ZID).Z <= Embedment_Z Then Base_Rt_Z = ZID
                 Next ZID
 
                 'Adjust Skin in Drag Zone (above the transition zone)
