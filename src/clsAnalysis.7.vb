@@ -151,7 +151,7 @@ Partial Public Class clsAnalysis
 				Dim tmp_a As Double = xDeclare.cFunction_Action.Calc_tz_qz_Resistance(nIload, dZ1)
 				dtz = tz(iMesh) * tmp_a
 				dtz1 = dtz1 + dtz
-				Dim Qz1 As Double = xDeclare.cPile_Resistance.Calc_Pile_Compression(iMesh - 1, dtz1)
+				Dim Qz1 As Double = xDeclare.cPile_Resistance.Calc_Pile_Compression(iMesh, dtz1)
 				Dim dL As Double = MeshInfo(iMesh).Z - MeshInfo(iMesh - 1).Z
 				Dim dS As Double = (Qz1 * dL) / 100
 				dZ1 = dZ1 + dS
