@@ -123,7 +123,7 @@ Partial Public Class clsAnalysis
         End If
         ' Mesh depths in MeshInfo are integers scaled by 100000. The clamped depth must be scaled
         ' the same way before it is compared with MeshInfo(k).Z.
-        Load_Test_Depth_Z *= 100000
+        Load_Test_Depth_Z = Math.Round(Load_Test_Depth_Z * 100000)
 
         GoTo_Exit_Sub = False
         If cVariables.Get_Base_Variable(841, 110) = "Include" Then GoTo_Exit_Sub = True
