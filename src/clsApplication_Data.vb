@@ -486,7 +486,13 @@ Public Class clsApplication_Data
             ListInfo(0).ID = ListIDCount
 
         Catch ex As Exception
-
+            Crash = True
+            AppLog.Add("")
+            AppLog.Add("=================================================")
+            AppLog.Add("...Exception: " & ex.Message)
+            AppLog.Add("...Problem with " & DatabasePath & ".")
+            AppLog.Add("!!!CRITICAL ERROR.  APPLICATION WILL TERMINATE!!!")
+            AppLog.Add("=================================================")
         End Try
 
     End Sub
