@@ -48,6 +48,7 @@ Public Class clsCone_Action
         If Result = vbNo Then Exit Function
 
         Dim OK As Boolean = cUser_Data.Delete_Data_By_VarID(182, "tData_Memo")
+        If Not OK Then Exit Function
         ' Counts, flag and title are reset after the delete so the stored state matches the
         ' emptied records.
         cVariables.Set_Base_Variable(1, 181, GroupID, 0, 1)
