@@ -143,7 +143,8 @@ Friend Class clsDatabase
         'Validate
         If DatabaseInfo.App_Name <> DB_App_Name Then DBFlag = False
         If DatabaseInfo.DB_Name <> DB_Name(DatabaseID) Then DBFlag = False
-        ' CInt needs DB_Version to be numeric text, and non-numeric text throws here.
+        ' CInt needs DB_Version to be numeric text, so non-numeric text is read as version "0".
+        If Not IsNumeric(DatabaseInfo.DB_Version) Then DatabaseInfo.DB_Version = "0"
         If CInt(DatabaseInfo.DB_Version) < DB_Min_Version(DatabaseID) Then DBFlag = False
         If CInt(DatabaseInfo.DB_Version) > DB_Max_Version(DatabaseID) Then DBFlag = False
 
@@ -281,9 +282,9 @@ Friend Class clsDatabase
         Dim ConnectionString As String = ""
         Dim DatabaseType As String = Get_Database_Type(DatabasePath, ConnectionString)
         Dim ColumnCount As Integer
-        Dim objDR As OleDbDataReader
+        Dim objDR As OleDbDataReader = Nothing
         Dim objDataCommand As OleDbCommand
-        Dim myConnection1 As OleDb.OleDbConnection
+        Dim myConnection1 As OleDb.OleDbConnection = Nothing
         Dim MyValues() As Object
 
         Try
@@ -326,6 +327,9 @@ Friend Class clsDatabase
 
             AppLog.Add("...Error in Load_ACCESS_Table_To_Array()")
             AppLog.Add("...Exception: " & ex.Message)
+
+            If objDR IsNot Nothing Then objDR.Close()
+            If myConnection1 IsNot Nothing Then myConnection1.Close()
 
             Load_ACCESS_Table_To_Array = -1
 
