@@ -204,7 +204,7 @@ Public Class clsFile_Action
                 With sfd
                     .Title = "Export SPT, CPT/CPTu Data to file"
                     .AddExtension = True
-                    .DefaultExt = "xls"
+                    .DefaultExt = "txt"
                     .Filter = "Text files (*.txt)|*.txt|All files (*.*)|*.*"
                     .FilterIndex = 1
                 End With
