@@ -644,7 +644,7 @@ Public Class clsForm_Action
     End Sub
 
     ''' <summary>
-    ''' Only the input forms listed here can be hidden by name, and any other name is ignored.
+    ''' Only the forms listed here can be hidden by name, and any other name is ignored.
     ''' </summary>
     Friend Sub Hide_Specific_Form(ByVal frmName As String)
         'Hides the specific frmName form, if visible (necessary to see the form under the new form, which
@@ -664,6 +664,7 @@ Public Class clsForm_Action
                 frmFunction.Visible = False
                 frmTZGraph.Visible = False
             Case "frmTZGraph" : frmTZGraph.Visible = False
+            Case "frmPile_Profile" : frmPile_Profile.Visible = False
 
         End Select
 
