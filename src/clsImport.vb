@@ -102,7 +102,7 @@ Public Class clsImport
                                     If Node = "Title" Then Title = DataValue
                                     If Node = "Title" Then bTitleID = True
                                     If Node = "Units" Then Units = DataValue
-                                    If Node = "Version" Then FileVersion = CDbl(DataValue)
+                                    If Node = "Version" Then FileVersion = Val(DataValue)
 
                                 Case "GROUPS"
                                     If Node = "GroupID" Then GroupID = CInt(DataValue)
@@ -526,7 +526,7 @@ Public Class clsImport
                 ' In user-defined mode, each segment is stored until a length smaller than the one
                 ' before it is found. The count becomes the last segment before that drop. For
                 ' example, lengths 5, 10, 15, 0 in slots 1 to 4 give Count = 3.
-                Dim Count As Integer = 1
+                Dim Count As Integer = 11
                 For n = 1 To 11
                     Call cVariables.Set_Base_Variable(Length(n), 825, Pilefilepntr, n, 1)
                     Call cVariables.Set_Base_Variable(Dia(n), 826, Pilefilepntr, n, 1)
@@ -1393,6 +1393,7 @@ Public Class clsImport
             End Select
 
         Catch ex As Exception
+            FileClose(fn)
             cAdmin.AppLog.Add("...Error in UniPile_4_0_All_Data()...")
             cAdmin.AppLog.Add("...Exception: " & ex.Message)
             Error_Message(1) = "Unknown error while attempting to import data.  "
