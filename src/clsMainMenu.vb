@@ -115,7 +115,9 @@ Friend Class clsMainMenu
                         ActiveArray(LevelNum) = J
                 End Select
 
-                myMenuSeparators(J).Visible = MenuInfo(J).Visible
+                If myMenuSeparators(J) IsNot Nothing Then
+                    myMenuSeparators(J).Visible = MenuInfo(J).Visible
+                End If
             End If
 
         Next
@@ -124,7 +126,7 @@ Friend Class clsMainMenu
         For J = 1 To UBound(MenuInfo)
             ' Top-level items join the strip only after the first pass has attached all their
             ' sub-items.
-            If MenuInfo(J).Level = 0 Then
+            If MenuInfo(J).Level = 0 AndAlso myMenuItems(J) IsNot Nothing Then
                 myMenuStrip.Items.Add(myMenuItems(J))
             End If
         Next J
