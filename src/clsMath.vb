@@ -208,11 +208,11 @@ Public Class clsMath
             If Dy = 0 Then GoTo cont
             If Dy > 0 Then Bpos = True
             If Bpos Then
-                If Yo <= Yk(M) And Yo >= Yk(k) Then
+                If Yo < Yk(M) And Yo >= Yk(k) Then
                     Bon = True
                 End If
             Else
-                If Yo <= Yk(k) And Yo >= Yk(M) Then
+                If Yo < Yk(k) And Yo >= Yk(M) Then
                     Bon = True
                 End If
             End If
@@ -380,7 +380,7 @@ cont:
                     IntgInfo(nDx, 2).Y = (Yb(nYx) + Yb(nYx + 1)) \ 2
                     IntgInfo(nDx, 3).Y = IntgInfo(nDx, 2).Y : IntgInfo(nDx, 4).Y = IntgInfo(nDx, 1).Y
 
-                    Ieb = (Yb(nYx) - Y(1))
+                    Ieb = Math.Abs(Yb(nYx) - Y(1))
                     Qv = Ieb * Meb + D(1)
                     IntgInfo(nDx, 0).Qo = Qv
                     IntgInfo(nDx, 1).Qo = Qv
