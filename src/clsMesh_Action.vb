@@ -194,7 +194,7 @@ Public Class clsMesh_Action
             DepthDbl = MeshZTemp(i - 1)
 
             Dim Whole As Double, [Decimal] As Integer
-            Whole = System.Math.Truncate(DepthDbl)
+            Whole = System.Math.Floor(DepthDbl)
             ' Recover the original 1-based position from the fraction, e.g. 2500.003 gives 3.
             [Decimal] = CInt((DepthDbl - Whole) * 1000)
 
