@@ -44,8 +44,8 @@ Public Class clsOutput_Options
         ' Stored selections are 1-based, while ComboBox indexes are 0-based, hence the -1 below.
         CurrentIndex = cVariables.Get_Base_Variable(351, 0, 0, 1)
 
-        ' A stored pile past the end of the list falls back to the first pile and is written back.
-        If CurrentIndex > PileList(0).Count Then CurrentIndex = 1
+        ' A stored pile below 1 or past the end of the list falls back to the first pile and is written back.
+        If CurrentIndex < 1 Or CurrentIndex > PileList(0).Count Then CurrentIndex = 1
         cVariables.Set_Base_Variable(CurrentIndex, 351, 0, 0, 1)
 
         cToolbar.myComboBox(52).SelectedIndex = CurrentIndex - 1
@@ -77,7 +77,7 @@ Public Class clsOutput_Options
         cToolbar.myComboBox(54).Items.Add("CPT")
 
         CurrentIndex = cVariables.Get_Base_Variable(352, 0, 0, 1)
-        If CurrentIndex > 2 Then CurrentIndex = 1
+        If CurrentIndex < 1 Or CurrentIndex > 2 Then CurrentIndex = 1
         cVariables.Set_Base_Variable(CurrentIndex, 352, 0, 0, 1)
 
         cToolbar.myComboBox(54).SelectedIndex = CurrentIndex - 1
