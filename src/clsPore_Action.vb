@@ -193,7 +193,7 @@ PF2:
 		' existed, so rows past the second stay stored but outside the count.
 		Count = cVariables.Get_Base_Variable(516, GroupID, 0, 1)
 		For iCtr As Integer = 1 To Count
-			For iFld As Integer = 0 To 1
+			For iFld As Integer = 0 To 2
 				cVariables.Set_Base_Variable(DefaultValue(iFld), DeleteField(iFld), GroupID, iCtr, 1)
 			Next
 		Next
