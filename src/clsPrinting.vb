@@ -209,8 +209,8 @@ Public Class clsPrinting
         Page_Margins(4) = PrintDialog_Pg.PageSettings.Margins.Bottom
         Page_Landscape = PrintDialog_Pg.PageSettings.Landscape
         Page_PrinterName = PrintDialog_Pg.PrinterSettings.PrinterName
-        Page_PaperName = PrintDialog_Pg.PrinterSettings.DefaultPageSettings.PaperSize.PaperName
-        Page_PaperSource = PrintDialog_Pg.PrinterSettings.DefaultPageSettings.PaperSource.SourceName
+        Page_PaperName = PrintDialog_Pg.PageSettings.PaperSize.PaperName
+        Page_PaperSource = PrintDialog_Pg.PageSettings.PaperSource.SourceName
 
         ' Convert Margins from Dialog Page to Variable Unit
 
