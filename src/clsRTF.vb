@@ -20,6 +20,10 @@ Public Class clsRTF
                             (ByVal hWnd As IntPtr, ByVal wMsg As Integer, ByVal wParam As Integer, _
                             ByRef lParam As FORMATRANGE) As IntPtr
 
+    Private Declare Auto Function SendMessageFormatRange Lib "USER32.DLL" Alias "SendMessage" _
+                            (ByVal hWnd As IntPtr, ByVal wMsg As Integer, ByVal wParam As Integer, _
+                            ByVal lParam As IntPtr) As IntPtr
+
     ''' <summary>
     ''' Turns &lt;s:text&gt; into a subscript and &lt;S:text&gt; into a superscript RTF group at
     ''' font size 20 half-points. Other &lt;...&gt; tags stay as they are but still count toward the
@@ -51,7 +55,7 @@ Public Class clsRTF
                 Dim Code As String
                 Code = Mid(Find_String, 2, 2)
                 ' For "<s:v>" the text between the two-letter code and ">" is "v".
-                Replace_String = Mid(Find_String, 4, Len(Find_String) - 4)
+                Replace_String = Mid(Find_String, 4, Math.Max(Len(Find_String) - 4, 0))
                 Select Case Code
                     Case "s:"
                         RTF_String_Replacement = "{\fs20\sub " & Replace_String & "}"
@@ -132,7 +136,7 @@ Public Class clsRTF
         wpar = 1
 
         SendMessageFormatRange(Me.Handle, EM_FORMATRANGE, wpar, lparam)
-        SendMessageFormatRange(Me.Handle, EM_FORMATRANGE, 0, Nothing)
+        SendMessageFormatRange(Me.Handle, EM_FORMATRANGE, 0, IntPtr.Zero)
         g.ReleaseHdc(hdc)
     End Sub
 End Class
