@@ -558,7 +558,7 @@ Public Class clsSettlement
         LayerText = ""
         LayerText = LayerText & "Invalid compressibility parameters in layer " & GroupName & ".  "
         ' Top and bottom are both tested. Without interpolation the bottom values equal the top
-        ' ones, except Bot_Cc and Bot_Ccr, which are always read from their own variables.
+        ' ones, except Bot_Cc and Bot_Ccr, which are then unused and so tested only when interpolating.
         If Method = kJanbu AndAlso (Top_mr < Top_mc Or Bot_mr < Bot_mc) Then
             s = LayerText
             s = s & "The recompression modulus number can't be smaller than the virgin modulus number.  "
@@ -569,7 +569,7 @@ Public Class clsSettlement
             s = s & "The recompression modulus can't be smaller than the compression modulus.  "
             s = s & "Revise soil parameters before proceding."
         End If
-        If Method = kConv_Non_Linear AndAlso (Top_Ccr > Top_Cc Or Bot_Ccr > Bot_Cc) Then
+        If Method = kConv_Non_Linear AndAlso (Top_Ccr > Top_Cc Or (Interpolate AndAlso Bot_Ccr > Bot_Cc)) Then
             s = LayerText
             s = s & "The recompression index can't be larger than the compression index.  "
             s = s & "Revise soil parameters before proceding."
