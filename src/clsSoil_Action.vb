@@ -48,6 +48,11 @@ Public Class clsSoil_Action
                     cVariables.Set_Base_Variable(Temp, VarID + 31, GroupID, 0, 1)
                     VarIDList = VarIDList & (VarID + 31) & Sep
                     ValueList = ValueList & Temp & Sep
+                    If Update1 = False And VarID = 709 Then
+                        cVariables.Set_Base_Variable(Temp, VarID + 32, GroupID, 0, 1)
+                        VarIDList = VarIDList & (VarID + 32) & Sep
+                        ValueList = ValueList & Temp & Sep
+                    End If
                 End If
         End Select
         Select Case VarID
