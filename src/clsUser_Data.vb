@@ -774,6 +774,8 @@ Public Class clsUser_Data
         Catch ex As Exception
             cAdmin.AppLog.Add("...Error in Update_tTree_Dataset_Table()...")
             cAdmin.AppLog.Add("...Exception: " + ex.Message)
+            ds.Tables("tTree").RejectChanges()
+            Throw
         End Try
 
     End Sub
