@@ -1065,7 +1065,7 @@ Public Class clsVariables
                 Case Else
                     If Value_Out < 0.03 Then Value_Out = 0
             End Select
-            Value_In = Value_Out.ToString("N")
+            Value_In = Value_Out.ToString()
         End If
 
         yValidate_Mesh_Spacing = Value_In
