@@ -69,7 +69,7 @@ Public Class frmAbout
 
         'My History
         Try
-            Dim sr2 As New System.IO.StreamReader(MyApp.History_Path)
+            Using sr2 As New System.IO.StreamReader(MyApp.History_Path)
             Dim line As String
             Do
                 line = sr2.ReadLine
@@ -79,7 +79,7 @@ Public Class frmAbout
                     list_history.Items.Add(line)
                 End If
             Loop While Not line Is Nothing
-            sr2.Close()
+            End Using
         Catch Ex As Exception
             ' On any read failure the list shows the path and the error message instead, so the
             ' window still opens.
