@@ -743,8 +743,8 @@ Public Class frmChart
         If Len(Tx) > 0 Then cChart.Header.Visible = True Else cChart.Header.Visible = False
 
         Footer = ""
-        If Len(Chart_Header(0)) > 0 Then Footer = Footer & Chart_Footer(0)
-        If Len(Chart_Header(1)) > 0 Then Footer = Footer & vbLf & Chart_Footer(1)
+        If Len(Chart_Footer(0)) > 0 Then Footer = Footer & Chart_Footer(0)
+        If Len(Chart_Footer(1)) > 0 Then Footer = Footer & vbLf & Chart_Footer(1)
 
         ' Add the footer info
         cChart.Footer.Style.Font = New Font(FontName, 9.75, FontStyle.Bold)
