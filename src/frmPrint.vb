@@ -42,8 +42,6 @@ Public Class frmPrint
         Click_Button = DirectCast(sender, Button)
         ' The returned value and the Select Case both use the captions, so renaming a button's
         ' Text changes what callers receive.
-        Selected_Button = Click_Button.Text
-
         Select Case Click_Button.Text
             Case "Page Setup..."
 
@@ -56,6 +54,7 @@ Public Class frmPrint
                 Me.Text = xDeclare.cPrinting.Printer_Setup()
 
             Case Else
+                Selected_Button = Click_Button.Text
                 ' Force Close Event for cancel or close operation:
                 Me.Close()
 
