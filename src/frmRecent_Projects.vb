@@ -456,6 +456,11 @@ Public Class frmRecent_Projects
         If CheckBox.Checked = True Then Preference = 1
         Call xDeclare.cVariables.Set_Base_Variable(Preference, 57, 1, 0, 0)
 
+    End Sub
+
+    ' Form has closed
+    Private Sub frmRecent_Projects_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+
         Me.Dispose()
 
     End Sub
