@@ -20,6 +20,7 @@ Public NotInheritable Class frmSplash
             Dim grfx As Graphics = Me.CreateGraphics
             Dim ReleaseNumber As String
             Dim xres As Single = grfx.DpiX
+            grfx.Dispose()
             AppTitle = My.Application.Info.Title
             ' AutoScaleMode is None, so label heights are scaled by hand from 96 dpi. For example,
             ' at 144 dpi the title gets 36 * 144 / 96 = 54 px.
