@@ -190,11 +190,9 @@ Public Class frmTreeGrid
             TreeInfo(i).Disable = grid(j, "Disable")
             TreeInfo(i).ImageID = grid(j, "ImgID")
             TreeInfo(i).Edit = grid(j, "Edit")
-            ' j moves to the next grid row only when the current row has a non-empty frmName.
+            ' j moves to the next grid row after every entry.
             ' Count ends up as the value of j.
-            If Len(TreeInfo(i).Name) > 0 Then
-                j = j + 1
-            End If
+            j = j + 1
         Next
         TreeInfo(0).Count = j
 
@@ -288,6 +286,7 @@ Public Class frmTreeGrid
         ' always apply to one kind.
         If frmName1 <> frmName2 Then
             grid.Select(e.NewRange.r1, e.NewRange.c1, e.NewRange.r1, e.NewRange.c1)
+            Exit Sub
         End If
 
         ' Hidden, disallowed rows can be selected but never update menus or run actions.
@@ -421,7 +420,7 @@ Public Class frmTreeGrid
                 End If
 
             Case "Excavations"
-                cMainMenu.Modify_Menu_Item(34, "Excavation Data...", True, True, False)
+                cMainMenu.Modify_Menu_Item(34, "Excavation Data...", False, True, False)
                 cMainMenu.Modify_Menu_Item(39, "Add New Excavation", True, True, False)
 
                 cToolbar.Modify_Toolbar_Button(36, "Excavation data...", 0, False, True, False)
