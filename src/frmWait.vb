@@ -23,6 +23,8 @@ Public Class frmWait
             Case Else : Label1.Text = "Updating results... Please wait."
         End Select
         Me.Visible = True
+        ' Lets the form and its message paint before the long job blocks the UI.
+        Application.DoEvents()
 
     End Sub
 
