@@ -147,4 +147,13 @@ Public Class AnalysisTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub A_Point_Level_With_A_Vertex_Between_Two_Rising_Edges_Lies_Outside()
+        ' Vertices 1 to 5 (index 0 is unused); (-5, 10) is level with vertex (20, 10), left of the polygon.
+        Dim X() As Integer = {0, 0, 10, 20, 30, 0}
+        Dim Y() As Integer = {0, 0, 0, 10, 20, 20}
+        Assert.Equal(-1, cMath.Check_XY_Inside_Polygon(-5, 10, X, Y))
+        Assert.Equal(1, cMath.Check_XY_Inside_Polygon(5, 10, X, Y))
+    End Sub
+
 End Class

@@ -43,6 +43,10 @@ Public Class DataTests
             Assert.Equal("39.37", Shown_Text(frmLayer, kLayer_Thickness))
             Units_Box.SelectedItem = "SI"
             Assert.Equal("12.00", Shown_Text(frmLayer, kLayer_Thickness))
+            ' A mesh spacing keeps its decimals after a value shown without any, such as the density.
+            cVariables.Get_Validated_Variable(kLayer_Density_top, Layer)
+            Type_In(frmLayer, 921, 0, "0.05")
+            Assert.Equal(0.05, CDbl(cVariables.Get_Base_Variable(921, Layer)))
         Finally
             Application_Mode = "DEMO"
         End Try
@@ -86,6 +90,23 @@ Public Class DataTests
             frmMeshZ.grid.CurrentCell = frmMeshZ.grid.Rows.Cast(Of DataGridViewRow).Last.Cells(1)
             Answer_Dialogs(Sub() frmMeshZ.btnDelete_Record.PerformClick(), "Yes", "Yes")
             Assert.Equal(Deleted, CInt(cVariables.Get_Base_Variable(923, kGroup_MeshZ)))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub Reset_Pore_Pressure_Clears_Every_Field_Of_The_Records()
+        Start_Program()
+        cData_Action.New_Project("", False)
+        cVariables.Set_Base_Variable(2, 516, kGroup_Initial_Pore)
+        For Record As Integer = 1 To 2
+            For Each VarID In {517, 518, 519}
+                cVariables.Set_Base_Variable(Record * 5, VarID, kGroup_Initial_Pore, Record)
+            Next
+        Next
+        Click_Node("frmPore")
+        Answer_Dialogs(Sub() frmPore.btnDelete_All.PerformClick(), "Yes", "Yes")
+        For Each VarID In {517, 518, 519}
+            Assert.Equal(0.0, CDbl(cVariables.Get_Base_Variable(VarID, kGroup_Initial_Pore, 2)))
         Next
     End Sub
 
