@@ -199,7 +199,7 @@ Partial Public Class clsAnalysis
         MeshZTemp.Add(Z)
 
 
-        '   Add Neutral_Plane, include_transition, pile_group_depth and soil surface depths..............................
+        '   Add Neutral_Plane, include_transition, pile_group_depth and O-cell test depths..............................
         Z = Neutral_Plane * 100000.0
         MeshZTemp.Add(Z)
 
@@ -217,9 +217,9 @@ Partial Public Class clsAnalysis
         Z = Transition_Zone_DepthA * 100000.0 : MeshZTemp.Add(Z)
         Z = Transition_Zone_DepthB * 100000.0 : MeshZTemp.Add(Z)
 
-        Dim Soil_Surface As Double
-        Soil_Surface = cVariables.Get_Base_Variable(165, 110, 0, 1)
-        Z = Soil_Surface * 100000.0 : MeshZTemp.Add(Z)
+        Dim Test_Depth_O_Cell As Double
+        Test_Depth_O_Cell = cVariables.Get_Base_Variable(165, 110, 0, 1)
+        Z = Test_Depth_O_Cell * 100000.0 : MeshZTemp.Add(Z)
 
         IncludeRNP = True
         ' When RNP is disregarded, neither the RNP depth nor the transition depth is added to the

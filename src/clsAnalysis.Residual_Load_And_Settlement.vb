@@ -30,7 +30,7 @@ Partial Public Class clsAnalysis
         Dim Total_Soil_Skin() As Double, RT_Soil() As Double
         Dim Base_Rt As Double
         Dim Add_Skin As Boolean, Add_Transition As Boolean
-        Dim Pile_Embedment As Double, Embedment_Depth As Double
+        Dim Residual_Toe As Double, Embedment_Depth As Double
         Dim Transition_Length As Double
         Dim Embedment_Z As Integer, Transition_Z As Integer
         Dim Base_Rt_Z As Integer, Transition_Rt_Z As Integer
@@ -84,7 +84,7 @@ Partial Public Class clsAnalysis
             '---------------------------------------------------------------------------------------
             '
             Percent_Retained = cVariables.Get_Base_Variable(844, 110, 0, 1)
-            Pile_Embedment = cVariables.Get_Base_Variable(843, 110, 0, 1)
+            Residual_Toe = cVariables.Get_Base_Variable(843, 110, 0, 1)
             Transition_Length = cVariables.Get_Base_Variable(846, 110, 0, 1)
             Add_Transition = False
             If Transition_Length > 0 Then Add_Transition = True
@@ -96,8 +96,8 @@ Partial Public Class clsAnalysis
             ' Clamping to 0..100 keeps RL_Top between 0 and Total_Rt(0), and keeps each Base_Skin
             ' step no larger than its full size.
             If Percent_Retained > 100 Then Percent_Retained = 100
-            If Pile_Embedment < 0 Then Pile_Embedment = 0
-            If Pile_Embedment > 100 Then Pile_Embedment = 100
+            If Residual_Toe < 0 Then Residual_Toe = 0
+            If Residual_Toe > 100 Then Residual_Toe = 100
 
             '
             '---------------------------------------------------------------------------------------
@@ -192,7 +192,7 @@ Partial Public Class clsAnalysis
             '-------------------------------------------------------
             'Define base resistance and resistance at top of the pile
             '-------------------------------------------------------
-            RL_Top = Total_Rt(0) * Pile_Embedment / 100
+            RL_Top = Total_Rt(0) * Residual_Toe / 100
             ' For example, Total_Rt(0) 1000 at 20% gives RL_Top 200; with RT_Soil 150 at the base,
             ' RL_Abt is 350.
             RL_Abt = RL_Top + RT_Soil(ZID_Base)
@@ -218,8 +218,7 @@ Partial Public Class clsAnalysis
             'Make sure that Pile_Embedment not equal zero (division by zero)
             '
             Embedment_Depth = xDeclare.Pile_Embedment
-            ' This reads xDeclare.Pile_Embedment, a depth, not the percentage held in the local
-            ' Pile_Embedment. The floor keeps later uses of this depth away from zero.
+            ' The pile embedment is a depth; the floor keeps later uses of it away from zero.
             If Embedment_Depth = 0 Then Embedment_Depth = 0.001
             '
             'Find Neutral pLane IF NOT LAST LOOP
