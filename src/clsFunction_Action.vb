@@ -360,9 +360,8 @@ Public Class clsFunction_Action
             For j = 1 To xDeclare.LayerInfo(0).Count
                 GroupID = xDeclare.LayerInfo(j).GroupID
                 Helper_Item = xDeclare.cVariables.Get_Validated_Variable(VarID_List(k), GroupID, 0, 1)
-                ' Contains is a substring test on the list text, so a name found anywhere within
-                ' it is left unchanged.
-                If Not Item.Contains(Helper_Item) Then
+                ' The list text is split at "|", so only a whole function name is left unchanged.
+                If Not Item.Split("|"c).Contains(Helper_Item) Then
                     VarID_Helper = -1
                     For m = 1 To xDeclare.FunctionInfo(0).Count
                         If Helper_Item.ToUpperInvariant = xDeclare.FunctionInfo(m).Text.ToUpperInvariant Then

@@ -66,6 +66,15 @@ Public Class DataTests
         Assert.True(Curve.Y.Length > 1)
         Assert.Equal(0.0, Curve.Y.Values(0))
         Assert.True(Curve.Y.Values.Zip(Curve.Y.Values.Skip(1), Function(a, b) b >= a).All(Function(Rising) Rising))
+        ' A renamed function is renamed in the layers, also where the old name is part of the new.
+        Dim Name As String = Shown_Text(frmFunction, kQW_Name) & " 2"
+        Application_Mode = "PROFESSIONAL"
+        Try
+            Type_In(frmFunction, kQW_Name, 0, Name)
+        Finally
+            Application_Mode = "DEMO"
+        End Try
+        Assert.Equal(Name, cVariables.Get_Base_Variable(kLayer_qz, LayerInfo(1).GroupID))
     End Sub
 
     <Fact>
